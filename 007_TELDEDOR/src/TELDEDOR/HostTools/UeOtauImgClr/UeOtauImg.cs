@@ -1,0 +1,67 @@
+namespace TELDEDOR.HostTools.UeOtauImgClr
+{
+    public unsafe class UeOtauImg
+    {
+        /// <summary>
+        /// Raw pointer to the native builder; every instance method passes it straight to
+        /// NativeModule, so it must point to a live object.
+        /// </summary>
+        private CUeOtauImg* mpUeOtauImg;
+
+        public static ushort CURRENT_APP_ID_DEFAULT = 1;
+
+        /// <summary>
+        /// Values match the native CUeOtauImg.ImageType, since Initialise casts between them by
+        /// number.
+        /// </summary>
+        public enum ImageType : int
+        {
+            EEPROM = 0,
+            FLASH = 1,
+            UNSUPPORTED = 2,
+        }
+
+        public enum SharedDataItem : int
+        {
+            CUR_APP = 0,
+            DEVICE_NAME = 1,
+            AUTH_KEY = 2,
+            APP_TABLE = 3,
+        }
+
+        /// <summary>
+        /// The version is expected to lie between GetMinDranebexOtauVersion and
+        /// GetMaxDranebexOtauVersion; on false, GetLastError gives the reason.
+        /// </summary>
+        public bool Initialise(ushort aDranebexOtauVersion, uint aDataOffsetWords, uint aAppOffsetWords, UeOtauImg.ImageType aImageType)
+        {
+            bool s = NativeModule.CUeOtauImgInitialise(mpUeOtauImg, aDranebexOtauVersion, aDataOffsetWords, aAppOffsetWords, (CUeOtauImg.ImageType)aImageType);
+            return s;
+        }
+
+        public bool AddSharedDataSection()
+        {
+            bool s = NativeModule.CUeOtauImgAddSharedDataSection(mpUeOtauImg);
+            return s;
+        }
+
+        public string GetLastError()
+        {
+            // Copies the native error text into a managed string.
+            string s = new string(NativeModule.StdStringCStr(NativeModule.CUeOtauImgGetLastError(mpUeOtauImg)));
+            return s;
+        }
+
+        public static ushort GetMaxDranebexOtauVersion()
+        {
+            ushort s = NativeModule.CUeOtauImgGetMaxDranebexOtauVersion();
+            return s;
+        }
+
+        public static ushort GetMinDranebexOtauVersion()
+        {
+            ushort s = NativeModule.CUeOtauImgGetMinDranebexOtauVersion();
+            return s;
+        }
+    }
+}
