@@ -748,7 +748,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             mHeapConfigC.Add("    config.acl_buffer_configuration"
                       + ".tx_pool_configurations = tx_pool_configs;");
             mHeapConfigC.Add("    config.max_whitelist_entries = "
-                      + "APP_BONDED_DEVICES_MAX" + "");
+                      + "APP_BONDED_DEVICES_MAX" + ";");
             mHeapConfigC.Add("    config.max_connection_oriented_channels = "
                       + "APP_L2CAP_CHANNELS" + ";");
             mHeapConfigC.Add("");
@@ -1179,7 +1179,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
                 // ArgumentOutOfRangeException.
                 this.barAppRamProgress.Value = 100;
                 this.barAppRamProgress.BackColor = Color.LightGray;
-                int percentage = appRamUsed / 100;
+                int percentage = appRamUsed * 100 / ramMemoryAvailable;
                 this.lblAppRamSize.Text = "ERROR (" + percentage + "%)";
             }
 
@@ -1499,7 +1499,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
                 // FindIndex gives -1 when no line contains "currentconfiguration", and Insert(-1)
                 // then throws ArgumentOutOfRangeException.
                 int cFileIndex = lines.FindIndex(x => x.Contains("currentconfiguration"));
-                lines.Insert(cFileIndex, " <file path=\"" + CUSTOM_STORES_FILE + "\" />");
+                lines.Insert(cFileIndex, " <file path=\"" + mCustomStoresFile + "\" />");
             }
 
             // Every earlier entry is removed before one is added per Debug and Release
@@ -1619,7 +1619,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
                 if (node.Nodes.Count > 0)
                 {
                     foreach (Node item in NodeRow(node.Nodes))
-                        yield return item.Cells[i];
+                        yield return item;
                 }
             }
             MessageHandler.DebugExit();
@@ -1917,6 +1917,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             MessageHandler.DebugEntry();
             mMpsSize = Convert.ToInt16(this.numUpDownMpsSize.Value);
             mPageEdited = true;
+            UpdateMemoryTab();
             UpdateStoreTab();
             MessageHandler.DebugExit();
         }

@@ -67,7 +67,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
                     continue;
                 }
                 
-                if (MemConfigAppUI.mChipType == MemConfigAppUI.ChipType.CHIP_TYPE_DRANEBEX_B31024 && item == MemConfigAppUI.MemoryType.MTP)
+                if (MemConfigAppUI.mChipType == MemConfigAppUI.ChipType.CHIP_TYPE_CSR_B31024 && item == MemConfigAppUI.MemoryType.MTP)
                 {
                     continue;
                 }

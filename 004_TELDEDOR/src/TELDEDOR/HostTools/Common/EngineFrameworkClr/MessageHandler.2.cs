@@ -714,6 +714,15 @@ namespace TELDEDOR.HostTools.Common.EngineFrameworkClr
             {
                 lResult = null;
             }
+            if (mEngineObserver != null)
+            {
+                GCHandle.FromIntPtr((IntPtr)mEngineObserver).Free();
+                mEngineObserver = null;
+            }
+            lock (sLiveHandlers)
+            {
+                sLiveHandlers.Remove(this);
+            }
         }
     }
 

@@ -1,0 +1,49 @@
+using System;
+using System.Collections.Generic;
+using System.Runtime.InteropServices;
+using std;
+using TELDEDOR.HostTools.Common.EngineFrameworkClr;
+using Xunit;
+
+public class MessageHandlerTests
+{
+    [Fact]
+    public void StaticMessagesReachTheEventsOfLiveHandlersOnly()
+    {
+        List<string> debug = new List<string>();
+        List<string> status = new List<string>();
+        MessageHandler handler = new MessageHandler();
+        handler.Debug += (s, e) => debug.Add(e.Level + ":" + e.Message);
+        handler.Status += (s, e) => status.Add(e.Level + ":" + e.Message);
+
+        MessageHandler.DebugBasicFormat("Store {0}", 7);
+        MessageHandler.DebugExit(42);
+        MessageHandler.StatusWarning("low battery");
+        handler.Dispose();
+        MessageHandler.StatusError("after dispose");
+
+        Assert.Equal(new[] { "Basic:Store 7", "EntryExit:<- 42" }, debug);
+        Assert.Equal(new[] { "Warning:low battery" }, status);
+    }
+
+    [Fact]
+    public unsafe void NativeCallbackReachesTheHandlerSetOnIt()
+    {
+        MessageHandler handler = new MessageHandler();
+        string received = null;
+        handler.Status += (s, e) => received = e.Level + ":" + e.Message;
+        CUnmanagedMessageHandler native = new CUnmanagedMessageHandler();
+        native.set(handler);
+
+        NativeBuffer source = default(NativeBuffer), copy = default(NativeBuffer);
+        *(IntPtr*)&source = Marshal.StringToHGlobalUni("chip reset");
+        Module1.AssignString(&copy, &source);
+        Module1.DestroyString(&source);
+        native.OnStatus(StatusLevels.Error, &copy);
+        Module1.DestroyString(&copy);
+
+        Assert.Equal("Error:chip reset", received);
+        native.Dispose();
+        handler.Dispose();
+    }
+}
