@@ -8,10 +8,12 @@ Public Class BlueTest3App
     ' This declaration is required (and is thereafter utilized
     ' as a free function) to add additional items to the System
     ' menu of the application.
-    Private Declare Function AppendMenu Lib "user32" Alias "AppendMenuA" (ByVal hMenu As Integer, _
+    <DllImport("user32", EntryPoint:="AppendMenuA", CharSet:=CharSet.Ansi)> _
+    Private Shared Function AppendMenu(ByVal hMenu As Integer, _
     ByVal wFlags As Integer, _
     ByVal wIDNewItem As Integer, _
     ByVal lpNewItem As String) As Integer
+    End Function
 
     <STAThread()> _
     Public Shared Sub Main()

@@ -1,0 +1,52 @@
+using System.Drawing;
+using System.Windows.Forms;
+
+namespace TELDEDOR.HostTools.Common.TestControl
+{
+    /// <summary>
+    /// A label and a text box bound to a TestParameter: the user's text goes to the parameter as
+    /// it is typed. Hidden while no parameter is bound.
+    /// </summary>
+    public class ArgumentEdit : UserControl
+    {
+        private readonly Label mLabel = new Label { AutoEllipsis = true };
+        private readonly TextBox mEdit = new TextBox();
+        private TestParameter mParameter;
+
+        public ArgumentEdit()
+        {
+            mLabel.SetBounds(0, 3, 112, 20);
+            mEdit.SetBounds(112, 0, 96, 20);
+            Controls.Add(mLabel);
+            Controls.Add(mEdit);
+            Size = new Size(208, 22);
+            Visible = false;
+            mEdit.TextChanged += (s, e) =>
+            {
+                if (mParameter != null)
+                {
+                    mParameter.Text = mEdit.Text;
+                }
+            };
+        }
+
+        public TestParameter TestParameter
+        {
+            get { return mParameter; }
+            set
+            {
+                mParameter = null;
+                mLabel.Text = value == null ? string.Empty : value.Name;
+                mEdit.Text = value == null ? string.Empty : value.Text;
+                mParameter = value;
+                Visible = value != null;
+            }
+        }
+
+        public override string Text
+        {
+            get { return mEdit.Text; }
+            set { mEdit.Text = value; }
+        }
+    }
+}

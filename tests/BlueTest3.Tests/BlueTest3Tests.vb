@@ -1,0 +1,235 @@
+Imports System.Diagnostics
+Imports System.IO
+
+Public Class BlueTest3Tests
+    Implements IDisposable
+
+    Private ReadOnly mFolder As String = AppDomain.CurrentDomain.BaseDirectory
+    Private mApp As BlueTest3App
+    Private mControl As BlueTest3Control
+
+    Public Sub New()
+        ' The program looks for TestEngine.dll in its working folder.
+        Environment.CurrentDirectory = mFolder
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If mApp IsNot Nothing AndAlso Not mApp.IsDisposed Then mApp.Close()
+    End Sub
+
+    ''' <summary>Starts the program on the chip given and connects as the user chooses.</summary>
+    Private Sub Start(ByVal chip As String, Optional ByVal transport As TransportTypes = TransportTypes.BCSP)
+        Environment.SetEnvironmentVariable("TESTENGINE_CHIP", chip)
+        mApp = New BlueTest3App()
+        mControl = CType(Member(mApp, "BlueTest3Control1"), BlueTest3Control)
+        Run(Sub()
+                mApp.Show()
+                Dim until As Date = Date.Now.AddSeconds(10)
+                While List.Items.Count = 0 AndAlso Date.Now < until
+                    Pump(20)
+                End While
+            End Sub,
+            Function(form, text)
+                CType(form, TransportDialog).TransportType = transport
+                Return DialogResult.OK
+            End Function)
+    End Sub
+
+    Private ReadOnly Property List() As ListBox
+        Get
+            Return CType(Member(mControl, "ListTests"), ListBox)
+        End Get
+    End Property
+
+    Private Function Names() As String()
+        Return List.Items.Cast(Of TestBase)().Select(Function(t) t.Name).ToArray()
+    End Function
+
+    Private Function Edit(ByVal index As Integer) As ArgumentEdit
+        Return CType(Member(mControl, "ArgumentEdit" & index), ArgumentEdit)
+    End Function
+
+    Private Function Button(ByVal name As String) As Button
+        Return CType(Member(mControl, name), Button)
+    End Function
+
+    Private Sub SelectTest(ByVal name As String)
+        List.SelectedItem = List.Items.Cast(Of TestBase)().First(Function(t) t.Name = name)
+    End Sub
+
+    ''' <summary>Runs the test as the user does and returns the lines it reported.</summary>
+    Private Function RunTest(ByVal name As String, ParamArray values As String()) As String
+        SelectTest(name)
+        For i As Integer = 0 To values.Length - 1
+            Edit(i).Text = values(i)
+        Next
+        Dim before As Integer = Report(0).Length, beforeResults As Integer = Report(1).Length
+        Dim messages As List(Of String) = Run(Sub() CallMember(List, "OnDoubleClick", EventArgs.Empty), Function(form, text) DialogResult.OK)
+        Return String.Join(vbLf, messages) & Report(0).Substring(before) & Report(1).Substring(beforeResults)
+    End Function
+
+    Private Function Report(Optional ByVal window As Integer = 0) As String
+        Return CType(Member(mControl, "mReportWindows"), TextBox())(window).Text
+    End Function
+
+    <Fact>
+    Public Sub StartNeedsTheEngineThenCancellingTheTransportEndsIt()
+        Dim reason As String = ""
+        Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        Assert.False(BlueTest3Control.IsDllValid(reason))
+        Assert.Equal("File 'TestEngine.dll' not found.", reason)
+        Environment.CurrentDirectory = mFolder
+        Assert.True(BlueTest3Control.IsDllValid(reason))
+
+        Using app As Process = Process.Start(New ProcessStartInfo("mono", "BlueTest3.exe") With {.UseShellExecute = False, .WorkingDirectory = mFolder})
+            Using xdotool As Process = Process.Start(New ProcessStartInfo("timeout", "20 xdotool search --sync --name ""^BlueTest3 - Transport$"" key --window %1 Escape") With {.UseShellExecute = False})
+                xdotool.WaitForExit()
+                Assert.Equal(0, xdotool.ExitCode)
+            End Using
+            Assert.True(app.WaitForExit(20000))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheTestsFollowTheChipFamilyAndTheTransport()
+        Start("BC5")
+        Assert.Contains("DEEP SLEEP", Names())
+        Assert.Contains("Get Freq. Offset", Names())
+        Assert.DoesNotContain("Set Freq. trim", Names())
+        Assert.True(Button("ButtonUser1").Visible)
+        mApp.Close()
+
+        Start("HYDRA")
+        Assert.Contains("Set Freq. trim", Names())
+        Assert.DoesNotContain("DEEP SLEEP", Names())
+        Assert.False(Button("ButtonUser1").Visible)
+        Assert.False(Button("ButtonUser2").Visible)
+        mApp.Close()
+
+        Start("BC7", TransportTypes.SPI)
+        SelectTest("RADIO STATUS")
+        Assert.False(Button("ButtonRun").Enabled)
+        Assert.Contains("Test disabled: Transport supporting HQ required", RunTest("RADIO STATUS"))
+    End Sub
+
+    <Fact>
+    Public Sub ParametersAreEditedAndCheckedOnConversion()
+        Start("BC5")
+        SelectTest("RXSTART1")
+        Assert.Equal(5, Enumerable.Range(0, 5).Count(Function(i) Edit(i).Visible))
+        Assert.Contains("Overflow during parameter conversion. Correct the parameter value(s).", RunTest("TXSTART", "70000"))
+        mApp.Close()
+
+        Start("BC7")
+        SelectTest("RXSTART1")
+        Assert.Equal(3, Enumerable.Range(0, 5).Count(Function(i) Edit(i).Visible))
+    End Sub
+
+    <Fact>
+    Public Sub RadioTestsRunOnceAndContinuously()
+        Start("BC5")
+        Assert.Contains("Radio Test TXSTART successful", RunTest("TXSTART", "2450", "65312"))
+        Dim status As String = RunTest("RADIO STATUS")
+        Assert.Contains("Internal transmission level: 32.", status)
+        Assert.Contains("Radio Test RADIO STATUS successful", status)
+
+        Assert.Contains("Radio Test CFG PKT successful", RunTest("CFG PKT", "4", "27"))
+        Dim rx As String = RunTest("RXDATA1", "2441", "0", "0")
+        Pump(1300)
+        Assert.True(Report().Split(ControlChars.Lf).Count(Function(l) l.StartsWith("RXPKTSTATS: NP: 800, NGP: 800")) >= 2)
+        Button("ButtonStop").PerformClick()
+        Dim stopped As Integer = Report().Length
+        Pump(700)
+        Assert.Equal(stopped, Report().Length)
+
+        RunTest("BIT ERR1", "2441", "0", "2", "10000")
+        Pump(700)
+        Assert.Contains("Bits received                    10000", Report())
+        CType(Member(mControl, "Option2"), RadioButton).Checked = True
+        Pump(700)
+        Assert.StartsWith("%BER  #Bit    #ACErr", Report(1))
+        Assert.Contains("0.07  20000", Report(1))
+        Button("ButtonStop").PerformClick()
+
+        Assert.Contains("Radio Test PCM LB successful", RunTest("PCM LB", "1"))
+        Assert.Contains("Radio Test PCM LB failed", RunTest("PCM LB", "9"))
+    End Sub
+
+    <Fact>
+    Public Sub DeviceTestsReportWhatTheChipAnswers()
+        Start("BC5")
+        Assert.Contains("ENABLE DUT MODE successful (Device made connectable)", RunTest("ENABLE DUT MODE"))
+        Assert.Contains("ENABLE DUT MODE successful (Device not made connectable)", RunTest("ENABLE DUT MODE"))
+        Assert.Contains("BLE TEST TX successful", RunTest("BLE TEST TX", "5", "37", "0"))
+        Assert.Contains("BLE TEST RX successful", RunTest("BLE TEST RX", "5", "0"))
+        Pump(100)
+        Dim ending As String = RunTest("BLE TEST END")
+        Assert.Matches("Received packet count: [1-9]", ending)
+        Assert.Contains("BLE TEST END successful", ending)
+
+        RunTest("Set PIO", "00F0", "00A0")
+        Dim read As String = RunTest("Read PIO")
+        Assert.Contains("PIO Mask: 0x00F0", read)
+        Assert.Contains("PIO Values: 0x00A0  0000000010100000", read)
+        Assert.Contains("Provoke Fault 0x0 successful", RunTest("Provoke Fault", "0"))
+        Assert.Contains("Chip version: BC5 0x2A00", RunTest("Read chip version"))
+    End Sub
+
+    <Fact>
+    Public Sub CrystalAndFrequencyTrimTestsFollowTheChip()
+        Start("BC5")
+        Dim offset As String = RunTest("Set Xtal Offset", "2441", "2441.01")
+        Assert.Contains("Calculated offset: 66", offset)
+        Assert.Contains("The operation was successful", offset)
+        Assert.Contains("Approx. frequency offset (kHz): -10.069", RunTest("Get Freq. Offset", "2441"))
+        Dim aborted As String = RunTest("Set Xtal Offset", "2441", "2441.01")
+        Assert.StartsWith("The current offset is non-zero.", aborted)
+        Assert.Contains("Operation aborted", aborted)
+        mApp.Close()
+
+        Start("HYDRA")
+        Assert.Contains("XtalFreqTrim MIB value for trim value 0x40 (64) = 0x20 (32)", RunTest("Set Freq. trim", "40"))
+    End Sub
+
+    <Fact>
+    Public Sub ResetsReportSuccessFailureOrAnInvalidHandle()
+        Start("BC5")
+        Button("ButtonUser1").PerformClick()
+        Assert.Contains("Chip cold reset : success", Report())
+        RunTest("Provoke Fault", "1")
+        Button("ButtonUser2").PerformClick()
+        Assert.Contains("Chip warm reset : failed", Report())
+        Button("ButtonUser1").PerformClick()
+        Button("ButtonUser2").PerformClick()
+        Assert.Contains("Chip warm reset : success", Report())
+
+        CType(Member(mControl, "DeviceControl"), Truetest).Disconnect()
+        Dim before As Integer = Report().Length
+        Button("ButtonUser1").PerformClick()
+        Dim reconnect As String = Report().Substring(before)
+        Assert.Contains("Invalid truetest handle. Attempting reconnection", reconnect)
+        Assert.Contains("Connected to BC5", reconnect)
+        Assert.NotEqual(0UI, CType(Member(mControl, "DeviceControl"), Truetest).truetest_handle)
+    End Sub
+
+    <Fact>
+    Public Sub AboutHelpAndClose()
+        Start("BC5")
+        Dim shown As New List(Of Form)
+        Run(Sub() mApp.ContextMenu.MenuItems(0).PerformClick(), Function(form, text)
+                                                                     shown.Add(form)
+                                                                     Return DialogResult.OK
+                                                                 End Function)
+        Run(Sub() CallMember(mApp, "WndProc", Message.Create(mApp.Handle, &H112, New IntPtr(1000), IntPtr.Zero)), Function(form, text)
+                                                                                                                     shown.Add(form)
+                                                                                                                     Return DialogResult.OK
+                                                                                                                 End Function)
+        Assert.Equal(2, shown.OfType(Of TELDEDOR.HostTools.Common.Dialogs.AboutDialog)().Count())
+        Assert.Equal(Application.StartupPath & "\help\bluetest3.chm", mControl.HelpFilePath)
+
+        Dim engine As Truetest = CType(Member(mControl, "DeviceControl"), Truetest)
+        Button("ButtonClose").PerformClick()
+        Assert.False(mApp.Visible)
+        Assert.Equal(0UI, engine.truetest_handle)
+    End Sub
+End Class

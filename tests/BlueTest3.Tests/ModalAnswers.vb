@@ -1,0 +1,83 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Answers the modal windows that a piece of the program opens while it runs, as a user would,
+''' and reaches the program's own members by name.
+''' </summary>
+Public Module ModalAnswers
+
+    ''' <summary>
+    ''' Runs action; each modal form shown meanwhile goes to answer with its message text, and the
+    ''' DialogResult answered closes it (None leaves it open). Returns the texts answered.
+    ''' </summary>
+    Public Function Run(ByVal action As Action, ByVal answer As Func(Of Form, String, DialogResult)) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim forms As New HashSet(Of Form)
+        Dim answered As New HashSet(Of Form)
+        Using timer As New Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       forms.UnionWith(Application.OpenForms.Cast(Of Form)())
+                                       answered.RemoveWhere(Function(f) Not f.Visible)
+                                       For Each form As Form In forms.ToArray()
+                                           If form.Modal AndAlso form.Visible AndAlso Not answered.Contains(form) Then
+                                               Dim text As String = MessageText(form)
+                                               Dim result As DialogResult = answer(form, text)
+                                               If result <> DialogResult.None Then
+                                                   seen.Add(text)
+                                                   answered.Add(form)
+                                                   form.DialogResult = DialogResult.None
+                                                   form.DialogResult = result
+                                               End If
+                                           End If
+                                       Next
+                                   End Sub
+            timer.Start()
+            action()
+        End Using
+        Return seen
+    End Function
+
+    Public Function MessageText(ByVal form As Form) As String
+        Dim message As FieldInfo = form.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Return If(message IsNot Nothing, CStr(message.GetValue(form)), form.Text)
+    End Function
+
+    ''' <summary>Lets the message loop run for ms milliseconds.</summary>
+    Public Sub Pump(ByVal ms As Integer)
+        Dim until As Date = Date.Now.AddMilliseconds(ms)
+        While Date.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        End While
+    End Sub
+
+    Private Const Any As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.Static
+
+    Public Function Member(ByVal owner As Object, ByVal name As String) As Object
+        Dim type As Type = owner.GetType()
+        While type IsNot Nothing
+            Dim f As FieldInfo = type.GetField(name, Any Or BindingFlags.DeclaredOnly)
+            If f IsNot Nothing Then Return f.GetValue(owner)
+            Dim p As PropertyInfo = type.GetProperty(name, Any Or BindingFlags.DeclaredOnly)
+            If p IsNot Nothing Then Return p.GetValue(owner, Nothing)
+            type = type.BaseType
+        End While
+        Throw New MissingMemberException(name)
+    End Function
+
+    Public Function CallMember(ByVal owner As Object, ByVal name As String, ParamArray args As Object()) As Object
+        Dim type As Type = owner.GetType()
+        While type IsNot Nothing
+            Dim m As MethodInfo = type.GetMethods(Any Or BindingFlags.DeclaredOnly).FirstOrDefault(Function(x) x.Name = name AndAlso x.GetParameters().Length = args.Length)
+            If m IsNot Nothing Then
+                Try
+                    Return m.Invoke(owner, args)
+                Catch e As TargetInvocationException
+                    Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(e.InnerException).Throw()
+                End Try
+            End If
+            type = type.BaseType
+        End While
+        Throw New MissingMemberException(name)
+    End Function
+End Module
