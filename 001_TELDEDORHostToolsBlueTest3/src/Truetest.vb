@@ -14,8 +14,8 @@ Public Class Truetest
     ''' <summary>The engine's handle while connected, 0 otherwise.</summary>
     Public truetest_handle As UInteger
     Public ChipFamily As Integer
-    Public ChipName As String = ""
     Public hqSupported As Boolean
+    Private mChipName As String = ""
 
     Public Sub New(ByVal reporter As IReporter)
         mReporter = reporter
@@ -30,18 +30,30 @@ Public Class Truetest
         End Set
     End Property
 
+    Public ReadOnly Property ChipName() As String Implements IDeviceControl.ChipName
+        Get
+            Return mChipName
+        End Get
+    End Property
+
+    Public ReadOnly Property Connected() As Boolean Implements IDeviceControl.Connected
+        Get
+            Return truetest_handle <> 0
+        End Get
+    End Property
+
     Public Function Connect() As Boolean Implements IDeviceControl.Connect
         Disconnect()
-        truetest_handle = teOpen(CInt(mTransport.TransportType), mTransport.Port, mTransport.BaudRate)
+        truetest_handle = teOpen(CInt(mTransport.Type), mTransport.Port, CInt(mTransport.BaudRate))
         If truetest_handle = 0 Then
             Return False
         End If
         Dim name As New StringBuilder(32)
         teGetChipName(truetest_handle, name, name.Capacity)
-        ChipName = name.ToString()
+        mChipName = name.ToString()
         ChipFamily = teGetChipFamily(truetest_handle)
         hqSupported = (teSupportsHq(truetest_handle) = 1)
-        mReporter.Report(IReporter.ReportWindows.Bluetest, String.Format("Connected to {0} on {1} {2}", ChipName, mTransport.TransportType, mTransport.Port))
+        mReporter.Report(IReporter.ReportWindows.Bluetest, String.Format("Connected to {0} on {1} {2}", ChipName, mTransport.Type, mTransport.Port))
         Return True
     End Function
 

@@ -7,8 +7,10 @@ Public Class Testdialog
 
     'Required to obtain a handle to the system menu
     Private Declare Function GetSystemMenu Lib "user32" (ByVal hwnd As Integer, ByVal bRevert As Boolean) As Integer
-    Private Declare Function AppendMenu Lib "user32" Alias "AppendMenuA" (ByVal hMenu As Integer, ByVal wFlags As Integer, _
+    <DllImport("user32", EntryPoint:="AppendMenuA", CharSet:=CharSet.Ansi)> _
+    Private Shared Function AppendMenu(ByVal hMenu As Integer, ByVal wFlags As Integer, _
                                                                           ByVal wIDNewItem As Integer, ByVal lpNewItem As String) As Integer
+    End Function
 
     Private Const MF_SEPARATOR As Integer = &H800
     Private Const WM_SYSCOMMAND As Integer = &H112

@@ -265,7 +265,6 @@ Public Class UetEngine
         Dim csVersion As UInt16
         Dim thisRes As Integer
         Dim firmwareErrors As Boolean = False
-        Dim res As Integer
 
         ' Report build ID
         thisRes = uEnergyTest.uetGetPtFwBuildId(mConnHandle, ptestFileName, buildId)
@@ -314,7 +313,7 @@ Public Class UetEngine
             thisRes = -1
         End If
 
-        Return res
+        Return thisRes
     End Function
 
     ''' <summary>
@@ -327,7 +326,6 @@ Public Class UetEngine
         Dim buildInfo As Text.StringBuilder
         Dim thisRes As Integer
         Dim firmwareErrors As Boolean = False
-        Dim res As Integer
 
         ' Report build ID
         thisRes = uEnergyTest.uetGetFwBuildId(mConnHandle, buildId)
@@ -363,7 +361,7 @@ Public Class UetEngine
             thisRes = -1
         End If
 
-        Return res
+        Return thisRes
     End Function
 
     Public Function LoadPtFirmware(Optional ByVal useResetMode As Boolean = False) As Integer ' Ptest flashed on chip is used if Nothing or "" is passed in PTestFwConnectionSettings.PtestFirmwareFile
@@ -473,7 +471,6 @@ Public Class UetEngine
     ''' reloading ptest in reset mode.
     ''' </summary>
     Public Function ColdReset() As Integer
-        Dim res As Integer
         Dim thisRes As Integer = 0
 
         ' cold reset the chip using current transport connection
@@ -496,7 +493,7 @@ Public Class UetEngine
             End If
         End If
 
-        Return res
+        Return thisRes
     End Function
 
 End Class

@@ -18,7 +18,7 @@ Public Class BlueTest3Tests
     End Sub
 
     ''' <summary>Starts the program on the chip given and connects as the user chooses.</summary>
-    Private Sub Start(ByVal chip As String, Optional ByVal transport As TransportTypes = TransportTypes.BCSP)
+    Private Sub Start(ByVal chip As String, Optional ByVal transport As TransportTypes = TransportTypes.TRANS_BCSP)
         Environment.SetEnvironmentVariable("TESTENGINE_CHIP", chip)
         mApp = New BlueTest3App()
         mControl = CType(Member(mApp, "BlueTest3Control1"), BlueTest3Control)
@@ -30,7 +30,7 @@ Public Class BlueTest3Tests
                 End While
             End Sub,
             Function(form, text)
-                CType(form, TransportDialog).TransportType = transport
+                CType(form, TransportDialog).Type = transport
                 Return DialogResult.OK
             End Function)
     End Sub
@@ -86,7 +86,9 @@ Public Class BlueTest3Tests
                 xdotool.WaitForExit()
                 Assert.Equal(0, xdotool.ExitCode)
             End Using
-            Assert.True(app.WaitForExit(20000))
+            Dim ended As Boolean = app.WaitForExit(20000)
+            If Not ended Then app.Kill()
+            Assert.True(ended)
         End Using
     End Sub
 
@@ -106,7 +108,7 @@ Public Class BlueTest3Tests
         Assert.False(Button("ButtonUser2").Visible)
         mApp.Close()
 
-        Start("BC7", TransportTypes.SPI)
+        Start("BC7", TransportTypes.TRANS_SPI)
         SelectTest("RADIO STATUS")
         Assert.False(Button("ButtonRun").Enabled)
         Assert.Contains("Test disabled: Transport supporting HQ required", RunTest("RADIO STATUS"))
@@ -208,7 +210,7 @@ Public Class BlueTest3Tests
         Button("ButtonUser1").PerformClick()
         Dim reconnect As String = Report().Substring(before)
         Assert.Contains("Invalid truetest handle. Attempting reconnection", reconnect)
-        Assert.Contains("Connected to BC5", reconnect)
+        Assert.Contains("Connected to BC5 on TRANS_BCSP", reconnect)
         Assert.NotEqual(0UI, CType(Member(mControl, "DeviceControl"), Truetest).truetest_handle)
     End Sub
 

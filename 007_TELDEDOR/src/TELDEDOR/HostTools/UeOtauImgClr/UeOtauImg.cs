@@ -10,6 +10,11 @@ namespace TELDEDOR.HostTools.UeOtauImgClr
 
         public static ushort CURRENT_APP_ID_DEFAULT = 1;
 
+        public UeOtauImg()
+        {
+            mpUeOtauImg = NativeModule.CUeOtauImgNew();
+        }
+
         /// <summary>
         /// Values match the native CUeOtauImg.ImageType, since Initialise casts between them by
         /// number.
@@ -55,6 +60,18 @@ namespace TELDEDOR.HostTools.UeOtauImgClr
         public static ushort GetMaxDranebexOtauVersion()
         {
             ushort s = NativeModule.CUeOtauImgGetMaxDranebexOtauVersion();
+            return s;
+        }
+
+        /// <summary>
+        /// Where an image of the OTAU version keeps its application; false for a version out of
+        /// range.
+        /// </summary>
+        public static bool GetDranebexOtauOffsets(ushort aDranebexOtauVersion, ref UeOtauImg.ImageType aImageType, ref uint aAppSizeBytes, ref uint aAppOffsetBytes)
+        {
+            CUeOtauImg.ImageType lType;
+            bool s = NativeModule.CUeOtauImgGetDranebexOtauOffsets(aDranebexOtauVersion, out lType, out aAppSizeBytes, out aAppOffsetBytes);
+            aImageType = (UeOtauImg.ImageType)lType;
             return s;
         }
 

@@ -11,14 +11,18 @@ namespace TELDEDOR.HostTools.Common.TestControl
     {
         private readonly Label mLabel = new Label { AutoEllipsis = true };
         private readonly TextBox mEdit = new TextBox();
+        private readonly ComboBox mChoice = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList, Visible = false };
         private TestParameter mParameter;
 
         public ArgumentEdit()
         {
             mLabel.SetBounds(0, 3, 112, 20);
             mEdit.SetBounds(112, 0, 96, 20);
+            mChoice.Bounds = mEdit.Bounds;
             Controls.Add(mLabel);
             Controls.Add(mEdit);
+            Controls.Add(mChoice);
+            mChoice.SelectedIndexChanged += (s, e) => mEdit.Text = mChoice.Text;
             Size = new Size(208, 22);
             Visible = false;
             mEdit.TextChanged += (s, e) =>
@@ -39,6 +43,17 @@ namespace TELDEDOR.HostTools.Common.TestControl
                 mLabel.Text = value == null ? string.Empty : value.Name;
                 mEdit.Text = value == null ? string.Empty : value.Text;
                 mParameter = value;
+                mChoice.Items.Clear();
+                mChoice.Visible = value != null && value.AllowedValues != null;
+                mEdit.Visible = !mChoice.Visible;
+                if (mChoice.Visible)
+                {
+                    foreach (long lAllowed in value.AllowedValues)
+                    {
+                        mChoice.Items.Add(lAllowed.ToString());
+                    }
+                    mChoice.SelectedItem = value.Text;
+                }
                 Visible = value != null;
             }
         }

@@ -12,6 +12,15 @@ namespace TELDEDOR.HostTools.Common.TestControl
         public static IDeviceControl mDeviceControl;
         public static IReporter mReporter;
 
+        /// <summary>A separator in the test list; it can't be run.</summary>
+        public static readonly TestBase NoTest = new Separator();
+
+        private sealed class Separator : TestBase
+        {
+            public Separator() : base(-1, "--------------------") { }
+            public override int PerformTest() { return 0; }
+        }
+
         protected TestBase(int id, string name)
         {
             ID = id;
@@ -33,6 +42,12 @@ namespace TELDEDOR.HostTools.Common.TestControl
             int lResult = PerformTest();
             report = GetReport();
             return lResult;
+        }
+
+        /// <summary>As RunTest(report), with the reason of a failure in error.</summary>
+        public virtual int RunTest(ref string report, ref string error)
+        {
+            return RunTest(ref report);
         }
 
         public abstract int PerformTest();

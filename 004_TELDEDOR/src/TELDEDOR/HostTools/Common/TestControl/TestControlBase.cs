@@ -14,12 +14,9 @@ namespace TELDEDOR.HostTools.Common.TestControl
     public class TestControlBase : UserControl, IReporter
     {
         /// <summary>A separator in the test list; it can't be run.</summary>
-        protected static readonly TestBase NoTest = new Separator();
-
-        private sealed class Separator : TestBase
+        protected static TestBase NoTest
         {
-            public Separator() : base(-1, "--------------------") { }
-            public override int PerformTest() { return 0; }
+            get { return TestBase.NoTest; }
         }
 
         protected readonly ListBox ListTests = new ListBox { Name = "listTests", IntegralHeight = false };
@@ -38,10 +35,12 @@ namespace TELDEDOR.HostTools.Common.TestControl
         protected readonly RadioButton Option2 = new RadioButton();
         private readonly TextBox[] mReportWindows = { NewReportWindow(), NewReportWindow() };
         private readonly Timer mContinuousTimer = new Timer();
+        private readonly Timer mConnectionTimer = new Timer { Interval = 100 };
         private ITransport mTransport;
         private TestBase mContinuousTest;
 
         public event EventHandler ButtonCloseClick;
+        public event EventHandler ConnectionAttempt;
         public event EventHandler ConnectionSuccess;
 
         public TestControlBase()
@@ -80,6 +79,11 @@ namespace TELDEDOR.HostTools.Common.TestControl
             ButtonClose.Click += (s, e) => ButtonCloseClick?.Invoke(this, e);
             Option1.CheckedChanged += (s, e) => ShowActiveReportWindow();
             mContinuousTimer.Tick += (s, e) => ContinuousTick();
+            mConnectionTimer.Tick += (s, e) =>
+            {
+                StopConnectionTimer();
+                Connect();
+            };
             EnableButtons(false);
         }
 
@@ -120,8 +124,49 @@ namespace TELDEDOR.HostTools.Common.TestControl
             }
         }
 
+        /// <summary>Connects again on the transport once the message loop runs.</summary>
+        protected void StartConnectionTimer()
+        {
+            mConnectionTimer.Start();
+        }
+
+        protected void StopConnectionTimer()
+        {
+            mConnectionTimer.Stop();
+        }
+
+        /// <summary>Empties the test list and the edits and disables the buttons, as before a connection.</summary>
+        protected void ResetUI()
+        {
+            StopCurrentTest();
+            ListTests.Items.Clear();
+            SelectTest(null);
+            EnableButtons(false);
+        }
+
+        /// <summary>Enables or disables the test list, Run and Stop; callable from any thread.</summary>
+        protected void EnableTests(bool enable)
+        {
+            EnableControl(ListTests, enable);
+            EnableControl(ButtonRun, enable);
+            EnableControl(ButtonStop, enable);
+        }
+
+        protected void EnableControl(Control control, bool enable)
+        {
+            if (control.InvokeRequired)
+            {
+                control.BeginInvoke((Action)(() => control.Enabled = enable));
+            }
+            else
+            {
+                control.Enabled = enable;
+            }
+        }
+
         private void Connect()
         {
+            ConnectionAttempt?.Invoke(this, EventArgs.Empty);
             StopCurrentTest();
             EnableButtons(false);
             ListTests.Items.Clear();
@@ -322,6 +367,11 @@ namespace TELDEDOR.HostTools.Common.TestControl
         public void ReportBits(IReporter.ReportWindows window, string format, uint value)
         {
             Report(window, string.Format(format, value) + "  " + Convert.ToString(value, 2).PadLeft(32, '0'));
+        }
+
+        public void ReportBits(IReporter.ReportWindows window, string format, ulong value)
+        {
+            Report(window, string.Format(format, value) + "  " + Convert.ToString((long)value, 2).PadLeft(64, '0'));
         }
 
         public void Clear(IReporter.ReportWindows window)

@@ -25,6 +25,17 @@ namespace TELDEDOR.HostTools.Common.TestControl
             dtUInt16_HEX = 11,
             dtUInt32_HEX = 12,
             dtFloat = 13,
+            dt_hex64 = 14,
+            dt_uint16 = TYPE_USHORT,
+            dt_uint32 = dtUInt32,
+            dt_double = dtFloat,
+            dt_hex = dtUInt32_HEX,
+        }
+
+        /// <summary>A parameter whose value is one of allowedValues, chosen from a list.</summary>
+        public TestParameter(string name, object value, eDataType type, long[] allowedValues) : this(name, value, type)
+        {
+            AllowedValues = allowedValues;
         }
 
         public TestParameter(string name, object value, eDataType type)
@@ -35,6 +46,7 @@ namespace TELDEDOR.HostTools.Common.TestControl
         }
 
         public string Name { get; }
+        public long[] AllowedValues { get; }
         public eDataType Type { get; }
 
         /// <summary>The value as text, as shown and edited.</summary>
@@ -45,7 +57,7 @@ namespace TELDEDOR.HostTools.Common.TestControl
             get
             {
                 return Type == eDataType.TYPE_HEX || Type == eDataType.dtUInt8_HEX
-                    || Type == eDataType.dtUInt16_HEX || Type == eDataType.dtUInt32_HEX;
+                    || Type == eDataType.dtUInt16_HEX || Type == eDataType.dtUInt32_HEX || Type == eDataType.dt_hex64;
             }
         }
 
@@ -72,6 +84,12 @@ namespace TELDEDOR.HostTools.Common.TestControl
                 }
                 return long.Parse(lText, NumberStyles.AllowLeadingSign, CultureInfo.InvariantCulture);
             }
+        }
+
+        /// <summary>The value as 64 bits, for 64-bit hex parameters.</summary>
+        public ulong Value64
+        {
+            get { return unchecked((ulong)Value); }
         }
 
         public double ValueDouble

@@ -1,4 +1,5 @@
 using System;
+using System.Net;
 
 namespace TELDEDOR.HostTools.Common.Transport
 {
@@ -7,12 +8,12 @@ namespace TELDEDOR.HostTools.Common.Transport
     public enum TransportTypes
     {
         None = 0,
-        BCSP = 1,
-        H4 = 2,
-        H5 = 4,
-        USB = 8,
-        SPI = 16,
-        All = BCSP | H4 | H5 | USB | SPI,
+        TRANS_BCSP = 1,
+        TRANS_H4 = 2,
+        TRANS_H5 = 4,
+        TRANS_USB = 8,
+        TRANS_SPI = 16,
+        All = TRANS_BCSP | TRANS_H4 | TRANS_H5 | TRANS_USB | TRANS_SPI,
     }
 
     /// <summary>Families of chip that a test engine reports.</summary>
@@ -23,11 +24,16 @@ namespace TELDEDOR.HostTools.Common.Transport
         HYDRA = 4,
     }
 
-    /// <summary>How to reach the chip: the transport chosen, its port and its speed.</summary>
+    /// <summary>
+    /// How to reach the chip: the transport chosen, its port, its speed (0 where it has none), its
+    /// address on a network and the engine's text for all of it.
+    /// </summary>
     public interface ITransport
     {
-        TransportTypes TransportType { get; }
+        TransportTypes Type { get; }
         string Port { get; }
-        int BaudRate { get; }
+        string Trans { get; }
+        uint BaudRate { get; }
+        IPAddress IPAddress { get; }
     }
 }

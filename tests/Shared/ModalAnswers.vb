@@ -65,6 +65,10 @@ Public Module ModalAnswers
         Throw New MissingMemberException(name)
     End Function
 
+    Public Sub SetField(ByVal owner As Object, ByVal name As String, ByVal value As Object)
+        owner.GetType().GetField(name, Any).SetValue(owner, value)
+    End Sub
+
     Public Function CallMember(ByVal owner As Object, ByVal name As String, ParamArray args As Object()) As Object
         Dim type As Type = owner.GetType()
         While type IsNot Nothing
