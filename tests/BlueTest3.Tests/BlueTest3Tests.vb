@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports System.IO
 
 Public Class BlueTest3Tests
@@ -81,15 +80,7 @@ Public Class BlueTest3Tests
         Environment.CurrentDirectory = mFolder
         Assert.True(BlueTest3Control.IsDllValid(reason))
 
-        Using app As Process = Process.Start(New ProcessStartInfo("mono", "BlueTest3.exe") With {.UseShellExecute = False, .WorkingDirectory = mFolder})
-            Using xdotool As Process = Process.Start(New ProcessStartInfo("timeout", "20 xdotool search --sync --name ""^BlueTest3 - Transport$"" key --window %1 Escape") With {.UseShellExecute = False})
-                xdotool.WaitForExit()
-                Assert.Equal(0, xdotool.ExitCode)
-            End Using
-            Dim ended As Boolean = app.WaitForExit(20000)
-            If Not ended Then app.Kill()
-            Assert.True(ended)
-        End Using
+        Assert.True(StartAndAct(mFolder, "BlueTest3.exe", "search --sync --name ""^BlueTest3 - Transport$"" key --window %1 Escape"))
     End Sub
 
     <Fact>
@@ -217,16 +208,7 @@ Public Class BlueTest3Tests
     <Fact>
     Public Sub AboutHelpAndClose()
         Start("BC5")
-        Dim shown As New List(Of Form)
-        Run(Sub() mApp.ContextMenu.MenuItems(0).PerformClick(), Function(form, text)
-                                                                     shown.Add(form)
-                                                                     Return DialogResult.OK
-                                                                 End Function)
-        Run(Sub() CallMember(mApp, "WndProc", Message.Create(mApp.Handle, &H112, New IntPtr(1000), IntPtr.Zero)), Function(form, text)
-                                                                                                                     shown.Add(form)
-                                                                                                                     Return DialogResult.OK
-                                                                                                                 End Function)
-        Assert.Equal(2, shown.OfType(Of TELDEDOR.HostTools.Common.Dialogs.AboutDialog)().Count())
+        Assert.Equal(2, AboutDialogsShown(mApp, 1000))
         Assert.Equal(Application.StartupPath & "\help\bluetest3.chm", mControl.HelpFilePath)
 
         Dim engine As Truetest = CType(Member(mControl, "DeviceControl"), Truetest)

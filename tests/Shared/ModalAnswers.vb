@@ -42,6 +42,33 @@ Public Module ModalAnswers
         Return If(message IsNot Nothing, CStr(message.GetValue(form)), form.Text)
     End Function
 
+    ''' <summary>
+    ''' Starts the program in folder as a user does, acts on its windows with xdotool (waiting for
+    ''' the window searched for) and returns whether the program then ended.
+    ''' </summary>
+    Public Function StartAndAct(ByVal folder As String, ByVal exe As String, ByVal xdotool As String) As Boolean
+        Using app As Diagnostics.Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", exe) With {.UseShellExecute = False, .WorkingDirectory = folder})
+            Using act As Diagnostics.Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("timeout", "20 xdotool " & xdotool) With {.UseShellExecute = False})
+                act.WaitForExit()
+            End Using
+            Dim ended As Boolean = app.WaitForExit(20000)
+            If Not ended Then app.Kill()
+            Return ended
+        End Using
+    End Function
+
+    ''' <summary>The About dialogs that the form's context menu and its system menu item open.</summary>
+    Public Function AboutDialogsShown(ByVal form As Form, ByVal systemMenuId As Integer) As Integer
+        Dim shown As New List(Of Form)
+        Dim answer As Func(Of Form, String, DialogResult) = Function(f, t)
+                                                                shown.Add(f)
+                                                                Return DialogResult.OK
+                                                            End Function
+        Run(Sub() form.ContextMenu.MenuItems(0).PerformClick(), answer)
+        Run(Sub() CallMember(form, "WndProc", Message.Create(form.Handle, &H112, New IntPtr(systemMenuId), IntPtr.Zero)), answer)
+        Return shown.OfType(Of TELDEDOR.HostTools.Common.Dialogs.AboutDialog)().Count()
+    End Function
+
     ''' <summary>Lets the message loop run for ms milliseconds.</summary>
     Public Sub Pump(ByVal ms As Integer)
         Dim until As Date = Date.Now.AddMilliseconds(ms)

@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports System.IO
 
 Public Class uEnergyTestAppTests
@@ -102,15 +101,7 @@ Public Class uEnergyTestAppTests
         Assert.Equal("uEnergyTestApp - Test Command Mode", mApp.Text)
         mApp.Close()
 
-        Using app As Process = Process.Start(New ProcessStartInfo("mono", "uEnergyTestApp.exe") With {.UseShellExecute = False, .WorkingDirectory = mFolder})
-            Using xdotool As Process = Process.Start(New ProcessStartInfo("timeout", "20 xdotool search --sync --name ""^Cancel$"" mousemove --window %1 5 5 click 1") With {.UseShellExecute = False})
-                xdotool.WaitForExit()
-                Assert.Equal(0, xdotool.ExitCode)
-            End Using
-            Dim ended As Boolean = app.WaitForExit(20000)
-            If Not ended Then app.Kill()
-            Assert.True(ended)
-        End Using
+        Assert.True(StartAndAct(mFolder, "uEnergyTestApp.exe", "search --sync --name ""^Cancel$"" mousemove --window %1 5 5 click 1"))
     End Sub
 
     <Fact>
@@ -211,16 +202,7 @@ Public Class uEnergyTestAppTests
         Assert.Contains("Disconnected", Report())
         Assert.True(Button("ButtonRun").Enabled)
 
-        Dim shown As New List(Of Form)
-        Run(Sub() mApp.ContextMenu.MenuItems(0).PerformClick(), Function(form, text)
-                                                                     shown.Add(form)
-                                                                     Return DialogResult.OK
-                                                                 End Function)
-        Run(Sub() CallMember(mApp, "WndProc", Message.Create(mApp.Handle, &H112, New IntPtr(1000), IntPtr.Zero)), Function(form, text)
-                                                                                                                     shown.Add(form)
-                                                                                                                     Return DialogResult.OK
-                                                                                                                 End Function)
-        Assert.Equal(2, shown.OfType(Of TELDEDOR.HostTools.Common.Dialogs.AboutDialog)().Count())
+        Assert.Equal(2, AboutDialogsShown(mApp, 1000))
         Assert.Equal(Application.StartupPath & "\help\BradeRel.chm", mControl.HelpFilePath)
         Button("ButtonClose").PerformClick()
         Assert.False(mApp.Visible)
