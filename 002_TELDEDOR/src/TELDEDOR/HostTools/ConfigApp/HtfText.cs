@@ -145,7 +145,9 @@ namespace TELDEDOR.HostTools.ConfigApp
                 }
                 else
                 {
+                    // Left in the text, the unclosed comment fails the parse that follows.
                     MessageHandler.DebugBasicFormat(CultureInfo.InvariantCulture, "Mismatched comment in :\n'{0}'", parserText);
+                    break;
                 }
             }
 
@@ -181,7 +183,8 @@ namespace TELDEDOR.HostTools.ConfigApp
                 }
                 else
                 {
-                    MessageHandler.DebugBasicFormat(CultureInfo.InvariantCulture, "Mismatched comment in :\n'{0}'", parserText);
+                    // A comment on the last line runs to the end of the text.
+                    parserText = parserText.Substring(0, indexOpening);
                 }
             }
 
