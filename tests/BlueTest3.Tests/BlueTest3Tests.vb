@@ -13,7 +13,7 @@ Public Class BlueTest3Tests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If mApp IsNot Nothing AndAlso Not mApp.IsDisposed Then mApp.Close()
+        Shutdown(mApp)
     End Sub
 
     ''' <summary>Starts the program on the chip given and connects as the user chooses.</summary>
@@ -80,7 +80,7 @@ Public Class BlueTest3Tests
         Environment.CurrentDirectory = mFolder
         Assert.True(BlueTest3Control.IsDllValid(reason))
 
-        Assert.True(StartAndAct(mFolder, "BlueTest3.exe", "search --sync --name ""^BlueTest3 - Transport$"" key --window %1 Escape"))
+        Assert.True(StartAndAct(mFolder, "BlueTest3.exe", "search --sync --onlyvisible --name ""^BlueTest3 - Transport$"" sleep 1 key --window %1 Escape"))
     End Sub
 
     <Fact>
@@ -90,14 +90,14 @@ Public Class BlueTest3Tests
         Assert.Contains("Get Freq. Offset", Names())
         Assert.DoesNotContain("Set Freq. trim", Names())
         Assert.True(Button("ButtonUser1").Visible)
-        mApp.Close()
+        Shutdown(mApp)
 
         Start("HYDRA")
         Assert.Contains("Set Freq. trim", Names())
         Assert.DoesNotContain("DEEP SLEEP", Names())
         Assert.False(Button("ButtonUser1").Visible)
         Assert.False(Button("ButtonUser2").Visible)
-        mApp.Close()
+        Shutdown(mApp)
 
         Start("BC7", TransportTypes.TRANS_SPI)
         SelectTest("RADIO STATUS")
@@ -111,7 +111,7 @@ Public Class BlueTest3Tests
         SelectTest("RXSTART1")
         Assert.Equal(5, Enumerable.Range(0, 5).Count(Function(i) Edit(i).Visible))
         Assert.Contains("Overflow during parameter conversion. Correct the parameter value(s).", RunTest("TXSTART", "70000"))
-        mApp.Close()
+        Shutdown(mApp)
 
         Start("BC7")
         SelectTest("RXSTART1")
@@ -178,7 +178,7 @@ Public Class BlueTest3Tests
         Dim aborted As String = RunTest("Set Xtal Offset", "2441", "2441.01")
         Assert.StartsWith("The current offset is non-zero.", aborted)
         Assert.Contains("Operation aborted", aborted)
-        mApp.Close()
+        Shutdown(mApp)
 
         Start("HYDRA")
         Assert.Contains("XtalFreqTrim MIB value for trim value 0x40 (64) = 0x20 (32)", RunTest("Set Freq. trim", "40"))

@@ -34,6 +34,10 @@ Public Module ModalAnswers
             timer.Start()
             action()
         End Using
+        ' A closed dialog lets go of its owner, so that its finalizer lays out no form.
+        For Each form As Form In forms
+            If Not form.Visible Then form.Owner = Nothing
+        Next
         Return seen
     End Function
 
@@ -68,6 +72,21 @@ Public Module ModalAnswers
         Run(Sub() CallMember(form, "WndProc", Message.Create(form.Handle, &H112, New IntPtr(systemMenuId), IntPtr.Zero)), answer)
         Return shown.OfType(Of TELDEDOR.HostTools.Common.Dialogs.AboutDialog)().Count()
     End Function
+
+    ''' <summary>
+    ''' Closes a program's form, answering Yes to what it asks, and disposes it with the dialogs it
+    ''' owns, so that no finalizer lays out a form that is gone.
+    ''' </summary>
+    Public Sub Shutdown(ByVal app As Form)
+        If app Is Nothing Then Return
+        For Each owned As Form In app.OwnedForms
+            owned.Owner = Nothing
+            owned.Dispose()
+        Next
+        If app.IsDisposed Then Return
+        Run(Sub() app.Close(), Function(f, t) DialogResult.Yes)
+        app.Dispose()
+    End Sub
 
     ''' <summary>Lets the message loop run for ms milliseconds.</summary>
     Public Sub Pump(ByVal ms As Integer)

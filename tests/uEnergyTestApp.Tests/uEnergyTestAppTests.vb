@@ -14,7 +14,7 @@ Public Class uEnergyTestAppTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If mApp IsNot Nothing AndAlso Not mApp.IsDisposed Then Run(Sub() mApp.Close(), Function(f, t) DialogResult.Yes)
+        Shutdown(mApp)
     End Sub
 
     ''' <summary>Answers the connection dialogs as a user does: OK, with the sample ptest firmware.</summary>
@@ -99,9 +99,9 @@ Public Class uEnergyTestAppTests
 
         Start("102x")
         Assert.Equal("uEnergyTestApp - Test Command Mode", mApp.Text)
-        mApp.Close()
+        Shutdown(mApp)
 
-        Assert.True(StartAndAct(mFolder, "uEnergyTestApp.exe", "search --sync --name ""^Cancel$"" mousemove --window %1 5 5 click 1"))
+        Assert.True(StartAndAct(mFolder, "uEnergyTestApp.exe", "search --sync --onlyvisible --name ""^Cancel$"" sleep 1 mousemove --window %1 5 5 click 1"))
     End Sub
 
     <Fact>
@@ -111,7 +111,7 @@ Public Class uEnergyTestAppTests
         Assert.Contains("  Build Info = uci_fw build=4321", Report())
         Assert.Contains("  UCI API Version = 0x0102", Report())
         Assert.Contains("CRYSTAL OFFSET CALC", List.Items.Cast(Of TestBase)().Select(Function(t) t.Name))
-        mApp.Close()
+        Shutdown(mApp)
 
         Environment.SetEnvironmentVariable("UENERGYTEST_CHIP", "101x")
         mApp = New Testdialog()
@@ -171,7 +171,7 @@ Public Class uEnergyTestAppTests
         Assert.Contains("AIO Voltage: 500mV", RunTest("AIO GET", "2"))
         Assert.Contains("LED SET successful", RunTest("LED SET", "FF", "1", "250", "100"))
         Assert.Contains("UART LOOPBACK successful", RunTest("UART LOOPBACK", "1", "38400"))
-        mApp.Close()
+        Shutdown(mApp)
 
         Start("102x")
         Assert.Contains("Crystal Offset = 4ppm", RunTest("CRYSTAL OFFSET CALC", "2442", "2442.01"))
