@@ -23,10 +23,7 @@ Public Class BlueTest3Tests
         mControl = CType(Member(mApp, "BlueTest3Control1"), BlueTest3Control)
         Run(Sub()
                 mApp.Show()
-                Dim until As Date = Date.Now.AddSeconds(10)
-                While List.Items.Count = 0 AndAlso Date.Now < until
-                    Pump(20)
-                End While
+                PumpUntil(Function() List.Items.Count > 0)
             End Sub,
             Function(form, text)
                 CType(form, TransportDialog).Type = transport
@@ -36,7 +33,7 @@ Public Class BlueTest3Tests
 
     Private ReadOnly Property List() As ListBox
         Get
-            Return CType(Member(mControl, "ListTests"), ListBox)
+            Return TestList(mControl)
         End Get
     End Property
 
@@ -53,22 +50,16 @@ Public Class BlueTest3Tests
     End Function
 
     Private Sub SelectTest(ByVal name As String)
-        List.SelectedItem = List.Items.Cast(Of TestBase)().First(Function(t) t.Name = name)
+        ModalAnswers.SelectTest(mControl, name)
     End Sub
 
     ''' <summary>Runs the test as the user does and returns the lines it reported.</summary>
     Private Function RunTest(ByVal name As String, ParamArray values As String()) As String
-        SelectTest(name)
-        For i As Integer = 0 To values.Length - 1
-            Edit(i).Text = values(i)
-        Next
-        Dim before As Integer = Report(0).Length, beforeResults As Integer = Report(1).Length
-        Dim messages As List(Of String) = Run(Sub() CallMember(List, "OnDoubleClick", EventArgs.Empty), Function(form, text) DialogResult.OK)
-        Return String.Join(vbLf, messages) & Report(0).Substring(before) & Report(1).Substring(beforeResults)
+        Return RunListedTest(mControl, name, values)
     End Function
 
     Private Function Report(Optional ByVal window As Integer = 0) As String
-        Return CType(Member(mControl, "mReportWindows"), TextBox())(window).Text
+        Return ReportText(mControl, window)
     End Function
 
     <Fact>

@@ -88,6 +88,42 @@ Public Module ModalAnswers
         app.Dispose()
     End Sub
 
+    ''' <summary>Lets the message loop run until done, ten seconds at most.</summary>
+    Public Sub PumpUntil(ByVal done As Func(Of Boolean))
+        Dim until As Date = Date.Now.AddSeconds(10)
+        While Not done() AndAlso Date.Now < until
+            Pump(20)
+        End While
+    End Sub
+
+    ''' <summary>The test list of a test panel.</summary>
+    Public Function TestList(ByVal panel As Control) As ListBox
+        Return CType(Member(panel, "ListTests"), ListBox)
+    End Function
+
+    Public Sub SelectTest(ByVal panel As Control, ByVal name As String)
+        TestList(panel).SelectedItem = TestList(panel).Items.Cast(Of TELDEDOR.HostTools.Common.TestControl.TestBase)().First(Function(t) t.Name = name)
+    End Sub
+
+    ''' <summary>The text of a test panel's report window, without carriage returns.</summary>
+    Public Function ReportText(ByVal panel As Control, Optional ByVal window As Integer = 0) As String
+        Return CType(Member(panel, "mReportWindows"), TextBox())(window).Text.Replace(vbCr, "")
+    End Function
+
+    ''' <summary>
+    ''' Runs a listed test as the user does, with the values typed into its edits in order, and
+    ''' returns the messages it showed and the lines it reported in both windows.
+    ''' </summary>
+    Public Function RunListedTest(ByVal panel As Control, ByVal name As String, ParamArray values As String()) As String
+        SelectTest(panel, name)
+        For i As Integer = 0 To values.Length - 1
+            CType(Member(panel, "ArgumentEdit" & i), Control).Text = values(i)
+        Next
+        Dim before As Integer = ReportText(panel, 0).Length, beforeResults As Integer = ReportText(panel, 1).Length
+        Dim messages As List(Of String) = Run(Sub() CallMember(TestList(panel), "OnDoubleClick", EventArgs.Empty), Function(form, text) DialogResult.OK)
+        Return String.Join(vbLf, messages) & ReportText(panel, 0).Substring(before) & ReportText(panel, 1).Substring(beforeResults)
+    End Function
+
     ''' <summary>Lets the message loop run for ms milliseconds.</summary>
     Public Sub Pump(ByVal ms As Integer)
         Dim until As Date = Date.Now.AddMilliseconds(ms)

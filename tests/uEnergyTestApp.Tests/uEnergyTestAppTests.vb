@@ -40,21 +40,14 @@ Public Class uEnergyTestAppTests
             End Sub, AddressOf Accept)
     End Sub
 
-    Private Sub PumpUntil(ByVal done As Func(Of Boolean))
-        Dim until As Date = Date.Now.AddSeconds(10)
-        While Not done() AndAlso Date.Now < until
-            Pump(20)
-        End While
-    End Sub
-
     Private ReadOnly Property List() As ListBox
         Get
-            Return CType(Member(mControl, "ListTests"), ListBox)
+            Return TestList(mControl)
         End Get
     End Property
 
     Private Function Report() As String
-        Return CType(Member(mControl, "mReportWindows"), TextBox())(0).Text.Replace(vbCr, "")
+        Return ReportText(mControl)
     End Function
 
     Private Function Button(ByVal name As String) As Button
@@ -63,13 +56,7 @@ Public Class uEnergyTestAppTests
 
     ''' <summary>Runs the test as the user does and returns the lines it reported.</summary>
     Private Function RunTest(ByVal name As String, ParamArray values As String()) As String
-        List.SelectedItem = List.Items.Cast(Of TestBase)().First(Function(t) t.Name = name)
-        For i As Integer = 0 To values.Length - 1
-            CType(Member(mControl, "ArgumentEdit" & i), ArgumentEdit).Text = values(i)
-        Next
-        Dim before As Integer = Report().Length
-        CallMember(List, "OnDoubleClick", EventArgs.Empty)
-        Return Report().Substring(before)
+        Return RunListedTest(mControl, name, values)
     End Function
 
     <Fact>
