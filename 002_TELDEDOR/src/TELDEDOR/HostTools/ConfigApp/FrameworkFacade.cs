@@ -12,7 +12,8 @@ namespace TELDEDOR.HostTools.ConfigApp
     /// <summary>
     /// The configuration framework as ConfigApp uses it: the keys' metadata, read from the
     /// metadata file, and each layer's values and the defaults, kept in a key store file that
-    /// lasts between runs. Values go in and out as HtfText: GetValue and GetDefault give
+    /// lasts between runs, with the key stores made on the device and the store each value is
+    /// kept in. Values go in and out as HtfText: GetValue and GetDefault give
     /// "NAME = value", SetValue takes the value alone and deletes on empty text. A value that does
     /// not parse is refused, with its reason left as the framework's last error.
     /// </summary>
@@ -22,7 +23,10 @@ namespace TELDEDOR.HostTools.ConfigApp
         public const string MetadataFileName = "ConfigKeys.xml";
 
         private readonly string mStoreFile;
+        private const string StoreLine = "store";
+
         private readonly Dictionary<string, string> mValues = new Dictionary<string, string>();
+        private readonly Dictionary<string, int> mValueStores = new Dictionary<string, int>();
 
         /// <summary>The facade over the shipped metadata and the user's key store.</summary>
         public FrameworkFacade()
@@ -55,15 +59,29 @@ namespace TELDEDOR.HostTools.ConfigApp
                 foreach (string lLine in File.ReadAllLines(storeFile))
                 {
                     string[] lParts = lLine.Split('\t');
-                    if (lParts.Length == 2)
+                    if (lParts[0] == StoreLine && lParts.Length == 5)
+                    {
+                        Stores.Add(new KeyStore
+                        {
+                            Id = int.Parse(lParts[1], CultureInfo.InvariantCulture),
+                            Location = (DeviceNvsTypes)Enum.Parse(typeof(DeviceNvsTypes), lParts[2]),
+                            SizeInBytes = int.Parse(lParts[3], CultureInfo.InvariantCulture),
+                            LinkedApplicationId = int.Parse(lParts[4], CultureInfo.InvariantCulture),
+                        });
+                    }
+                    else if (lParts.Length == 3)
                     {
                         mValues[lParts[0]] = Uri.UnescapeDataString(lParts[1]);
+                        mValueStores[lParts[0]] = int.Parse(lParts[2], CultureInfo.InvariantCulture);
                     }
                 }
             }
         }
 
         public List<Subsystem> Subsystems { get; } = new List<Subsystem>();
+
+        /// <summary>The key stores made on the device, in the order they were made.</summary>
+        public List<KeyStore> Stores { get; } = new List<KeyStore>();
 
         private static int Number(XmlElement element, string name)
         {
@@ -78,11 +96,11 @@ namespace TELDEDOR.HostTools.ConfigApp
                 : long.Parse(lText, CultureInfo.InvariantCulture);
         }
 
-        private static void ReadEnums(XmlElement element, List<KeyValuePair<string, int>> enums)
+        private static void ReadEnums(XmlElement element, Action<string, int> add)
         {
             foreach (XmlElement lEnum in element.SelectNodes("enum"))
             {
-                enums.Add(new KeyValuePair<string, int>(lEnum.GetAttribute("name"), Number(lEnum, "value")));
+                add(lEnum.GetAttribute("name"), Number(lEnum, "value"));
             }
         }
 
@@ -112,7 +130,7 @@ namespace TELDEDOR.HostTools.ConfigApp
                 lMetadata.ArrayMinLength = int.Parse(lRange[0], CultureInfo.InvariantCulture);
                 lMetadata.ArrayMaxLength = int.Parse(lRange[1], CultureInfo.InvariantCulture);
             }
-            ReadEnums(key, lMetadata.Details.Enums);
+            ReadEnums(key, lMetadata.Details.Enums.Add);
             foreach (XmlElement lField in key.SelectNodes("field"))
             {
                 lMetadata.Details.StructFields.Add(new StructField { MetaData = ReadKey(lField), ElemBitWidth = Number(lField, "bitwidth") });
@@ -126,7 +144,7 @@ namespace TELDEDOR.HostTools.ConfigApp
                     Min = lIndexElement.HasAttribute("min") ? Int64(lIndexElement, "min") : 0,
                     Max = lIndexElement.HasAttribute("max") ? Int64(lIndexElement, "max") : 0,
                 };
-                ReadEnums(lIndexElement, lIndex.Enums);
+                ReadEnums(lIndexElement, (name, value) => lIndex.Enums.Add(name, (uint)value));
                 lMetadata.TableIndexes.Add(lIndex);
             }
             return lMetadata;
@@ -187,6 +205,7 @@ namespace TELDEDOR.HostTools.ConfigApp
             if (string.IsNullOrEmpty(htfText))
             {
                 mValues.Remove(lKey);
+                mValueStores.Remove(lKey);
             }
             else
             {
@@ -198,10 +217,35 @@ namespace TELDEDOR.HostTools.ConfigApp
                     return false;
                 }
                 mValues[lKey] = htfText;
+                mValueStores[lKey] = store;
             }
-            Directory.CreateDirectory(Path.GetDirectoryName(mStoreFile));
-            File.WriteAllLines(mStoreFile, mValues.Select(v => v.Key + "\t" + Uri.EscapeDataString(v.Value)));
+            Save();
             return true;
         }
+
+        /// <summary>Makes a key store at the location on the device, and writes the key store file.</summary>
+        public void CreateStore(DeviceNvsTypes location, int storeId, int sizeInBytes, int linkedApplicationId)
+        {
+            Stores.Add(new KeyStore { Location = location, Id = storeId, SizeInBytes = sizeInBytes, LinkedApplicationId = linkedApplicationId });
+            Save();
+        }
+
+        /// <summary>The stores, then each value with the store it is kept in.</summary>
+        private void Save()
+        {
+            Directory.CreateDirectory(Path.GetDirectoryName(mStoreFile));
+            File.WriteAllLines(mStoreFile,
+                Stores.Select(s => string.Join("\t", StoreLine, s.Id, s.Location, s.SizeInBytes, s.LinkedApplicationId))
+                .Concat(mValues.Select(v => v.Key + "\t" + Uri.EscapeDataString(v.Value) + "\t" + (mValueStores.ContainsKey(v.Key) ? mValueStores[v.Key] : 0))));
+        }
+    }
+
+    /// <summary>A store on the device that keeps configuration values: where it is, its id and size, and the application it serves (0 for none).</summary>
+    public class KeyStore
+    {
+        public DeviceNvsTypes Location { get; set; }
+        public int Id { get; set; }
+        public int SizeInBytes { get; set; }
+        public int LinkedApplicationId { get; set; }
     }
 }

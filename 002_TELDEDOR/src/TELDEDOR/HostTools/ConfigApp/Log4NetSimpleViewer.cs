@@ -2,6 +2,7 @@ namespace TELDEDOR.HostTools.ConfigApp
 {
     using System;
     using System.ComponentModel;
+    using System.Linq;
     using System.Threading;
     using System.Windows.Forms;
 
@@ -32,13 +33,29 @@ namespace TELDEDOR.HostTools.ConfigApp
 
         /// <summary>
         /// Polls mWatchingLog every 500 ms, so it can take up to 500 ms to end after the flag is
-        /// cleared.
+        /// cleared. Each time, once the window is made, it appends to the text box what was
+        /// logged to log4net's memory appenders since, in their layout.
         /// </summary>
         private void LogWatcher()
         {
             while (this.mWatchingLog)
             {
                 System.Threading.Thread.Sleep(500);
+                if (this.IsHandleCreated)
+                {
+                    var text = new System.IO.StringWriter();
+                    foreach (var appender in log4net.LogManager.GetRepository(typeof(Log4NetSimpleViewer).Assembly).GetAppenders().OfType<log4net.Appender.MemoryAppender>())
+                    {
+                        foreach (var loggingEvent in appender.PopAllEvents())
+                        {
+                            appender.Layout.Format(text, loggingEvent);
+                        }
+                    }
+                    if (text.GetStringBuilder().Length > 0)
+                    {
+                        this.BeginInvoke((Action)(() => this.textBox1.AppendText(text.ToString())));
+                    }
+                }
             }
         }
 

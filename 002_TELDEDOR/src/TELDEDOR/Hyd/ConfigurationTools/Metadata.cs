@@ -61,7 +61,25 @@ namespace TELDEDOR.Hyd.ConfigurationTools
         public IndexTypeEnum Type { get; set; }
         public long Min { get; set; }
         public long Max { get; set; }
-        public List<KeyValuePair<string, int>> Enums { get; } = new List<KeyValuePair<string, int>>();
+        public Dictionary<string, uint> Enums { get; } = new Dictionary<string, uint>();
+    }
+
+    /// <summary>A value with the name it is shown by.</summary>
+    public class NamedValue<T>
+    {
+        public NamedValue(string name, T value)
+        {
+            Name = name;
+            Value = value;
+        }
+
+        public string Name { get; private set; }
+        public T Value { get; private set; }
+
+        public override string ToString()
+        {
+            return Name;
+        }
     }
 
     /// <summary>A field of a structure key: its own metadata and, for a bit field, its width.</summary>
@@ -74,7 +92,18 @@ namespace TELDEDOR.Hyd.ConfigurationTools
     /// <summary>The enumerators of an enum key and the fields of a structure key, in order.</summary>
     public class MetadataDetails
     {
-        public List<KeyValuePair<string, int>> Enums { get; } = new List<KeyValuePair<string, int>>();
+        public MetadataDetails()
+        {
+        }
+
+        /// <summary>Details made for a type of its own, such as an editor's enumerators.</summary>
+        public MetadataDetails(string name)
+        {
+            Name = name;
+        }
+
+        public string Name { get; private set; }
+        public Dictionary<string, int> Enums { get; set; } = new Dictionary<string, int>();
         public List<StructField> StructFields { get; } = new List<StructField>();
     }
 
@@ -89,6 +118,9 @@ namespace TELDEDOR.Hyd.ConfigurationTools
         public string Name { get; set; }
         public string Label { get; set; }
         public string Description { get; set; }
+
+        /// <summary>The key's object identifier, where it has one.</summary>
+        public string Oid { get; set; }
         public MetadataTypes MetadataType { get; set; }
         public SimpleElementTypes SimpleType { get; set; }
 
