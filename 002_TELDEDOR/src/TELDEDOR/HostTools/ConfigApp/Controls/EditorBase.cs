@@ -1,6 +1,7 @@
 using System;
 using System.ComponentModel;
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace TELDEDOR.HostTools.ConfigApp.Controls
@@ -48,6 +49,23 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
         protected virtual Size ResizeControls()
         {
             return EditControl == null ? Size.Empty : EditControl.Size + Padding.Size + AdditionalSpaceRequired;
+        }
+
+        /// <summary>
+        /// Under Mono an ErrorProvider shows its icon in a control it puts beside the control it
+        /// marks. The key editor finds its index editors by their position among their siblings,
+        /// so that control is taken out again.
+        /// </summary>
+        protected override void OnParentChanged(EventArgs e)
+        {
+            base.OnParentChanged(e);
+            if (Parent != null)
+            {
+                foreach (Control lSibling in Parent.Controls.Cast<Control>().Where(c => c.GetType().DeclaringType == typeof(ErrorProvider)).ToList())
+                {
+                    Parent.Controls.Remove(lSibling);
+                }
+            }
         }
 
         public void BeginInit()

@@ -639,9 +639,10 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
             else if (panelRawEditor.Visible)
             {
                 string textValue = textBoxRaw.Text;
-                // Each line break in the raw text becomes a backslash followed by a line feed
-                // before it is passed to SetValue. For example, "a" CRLF "b" becomes "a\" LF "b".
-                textValue = textValue.Replace(Environment.NewLine, "\\\n");
+                // Each line break in the raw text becomes HtfText's line continuation, a backslash
+                // followed by a carriage return, before it is passed to SetValue. For example, "a"
+                // CRLF "b" becomes "a\" CR "b".
+                textValue = textValue.Replace(Environment.NewLine, "\\\r");
 
                 ok = this.SaveValues(textValue);
             }
@@ -917,7 +918,7 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
             if (panelRawEditor.Visible)
             {
                 string textValue = textBoxRaw.Text;
-                textValue = textValue.Replace(Environment.NewLine, "\\\n");
+                textValue = textValue.Replace(Environment.NewLine, "\\\r");
 
 
                 ok &=

@@ -1,0 +1,269 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using DevComponents.AdvTree;
+using TELDEDOR.HostTools.Common.EngineFrameworkClr;
+using TELDEDOR.HostTools.ConfigApp;
+using TELDEDOR.HostTools.ConfigApp.Controls;
+using TELDEDOR.Hyd.ConfigurationTools;
+using Xunit;
+using static ModalAnswers;
+
+/// <summary>The main window and the key editor, driven as a user drives them.</summary>
+public class MainWindowTests : IDisposable
+{
+    private readonly string mStore = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "keys.store");
+    private readonly string mMetadata = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, FrameworkFacade.MetadataFileName);
+    private FrameworkFacade mFacade;
+    private MainForm mWindow;
+
+    private FrameworkFacade Facade()
+    {
+        return new FrameworkFacade(mMetadata, mStore);
+    }
+
+    /// <summary>Starts the program's main window over the test's key store.</summary>
+    private void Start()
+    {
+        mFacade = Facade();
+        mWindow = new MainForm(mFacade);
+        mWindow.Show();
+        Pump(100);
+    }
+
+    public void Dispose()
+    {
+        if (mWindow != null)
+        {
+            Field<KeyEditor>(mWindow, "mKeyEditor").Dispose();
+            mWindow.Dispose();
+        }
+    }
+
+    private static void Pump(int milliseconds)
+    {
+        DateTime end = DateTime.Now.AddMilliseconds(milliseconds);
+        do
+        {
+            Application.DoEvents();
+            System.Threading.Thread.Sleep(10);
+        }
+        while (DateTime.Now < end);
+    }
+
+    private KeyEditor Editor
+    {
+        get { return Field<KeyEditor>(mWindow, "mKeyEditor"); }
+    }
+
+    private IEnumerable<Node> KeyNodes
+    {
+        get { return Field<AdvTree>(mWindow, "mKeyList").Nodes[0].Nodes.Cast<Node>(); }
+    }
+
+    /// <summary>Chooses the key in the list; the texts of the messages shown meanwhile, answered with answer.</summary>
+    private List<string> Choose(string name, DialogResult answer = DialogResult.OK)
+    {
+        return Run(() => Field<AdvTree>(mWindow, "mKeyList").SelectedNode = KeyNodes.First(n => n.Cells[1].Text == name), (f, t) => answer);
+    }
+
+    private void Layer(string name)
+    {
+        Field<ToolStripComboBox>(mWindow, "mLayerBox").SelectedItem = name;
+    }
+
+    private Button Button(string name)
+    {
+        return Field<Button>(Editor, name);
+    }
+
+    private List<string> Click(string button, DialogResult answer = DialogResult.Yes)
+    {
+        return Run(() => Button(button).PerformClick(), (f, t) => answer);
+    }
+
+    private ToolStripMenuItem Menu(params string[] path)
+    {
+        ToolStripItemCollection items = mWindow.MainMenuStrip.Items;
+        ToolStripMenuItem item = null;
+        foreach (string text in path)
+        {
+            item = items.OfType<ToolStripMenuItem>().First(i => i.Text.Replace("&", "") == text);
+            items = item.DropDownItems;
+        }
+        return item;
+    }
+
+    private List<ValueEditorBase> ValueEditors
+    {
+        get { return Field<FlowLayoutPanel>(Editor, "panelValueEditor").Controls.Cast<ValueEditorBase>().ToList(); }
+    }
+
+    private static void Type(ValueEditorBase editor, string text)
+    {
+        editor.EditControl.Text = text;
+    }
+
+    private string Stored(string name, LayerIndex layer, params int[] indexes)
+    {
+        FrameworkFacade facade = Facade();
+        string text = facade.GetValue(facade.Subsystems[0], facade.Subsystems[0].Keys.First(k => k.Name == name).Psid, indexes, (int)layer);
+        return System.Text.RegularExpressions.Regex.Replace(text, @"(\\?\s)+", " ").Trim();
+    }
+
+    private void Preset(string name, LayerIndex layer, string value, params int[] indexes)
+    {
+        FrameworkFacade facade = Facade();
+        Metadata key = facade.Subsystems[0].Keys.First(k => k.Name == name);
+        Assert.True(new NodeData(facade, facade.Subsystems[0], key).SetValue(0, 0, layer, indexes, value));
+    }
+
+    [Fact]
+    public void StartListsTheKeysAndShowsTheChosenOne()
+    {
+        Preset("MAX_CONNECTIONS", LayerIndex.Layer2, "5");
+        Start();
+        Assert.Equal(11, KeyNodes.Count());
+        Choose("MAX_CONNECTIONS");
+        Assert.Equal("1 (0x0001) : Maximum connections", Field<Label>(Editor, "labelValueName").Text);
+        Assert.Equal("The most links the device keeps at once.", Field<RichTextBox>(Editor, "textBoxDescription").Text);
+        Assert.Equal("5", ValueEditors.Single().EditControl.Text);
+    }
+
+    [Fact]
+    public void TypedValuesAreSetAndReadAfterARestartAndOutOfRangeValuesAreRefused()
+    {
+        Start();
+        var typed = new[]
+        {
+            new[] { "CLASS_OF_DEVICE", "0x123456", "CLASS_OF_DEVICE = 0x00123456" },
+            new[] { "TX_POWER_OFFSET", "-7", "TX_POWER_OFFSET = -7" },
+            new[] { "DEVICE_NAME", "Speaker", "DEVICE_NAME = \"Speaker\"" },
+            new[] { "PAIRING_KEY", "0A 0B", "PAIRING_KEY = [ 0A 0B ]" },
+        };
+        foreach (string[] key in typed)
+        {
+            Choose(key[0]);
+            Click("buttonAddKey");
+            Type(ValueEditors[0], key[1]);
+            Assert.Empty(Click("buttonSet"));
+        }
+        Choose("RADIO_MODE");
+        Click("buttonAddKey");
+        ((ComboBox)ValueEditors[0].EditControl).SelectedIndex = 2;
+        Click("buttonSet");
+        Choose("SNIFF_PARAMS");
+        Click("buttonAddKey");
+        var elements = All(ValueEditors[0]).OfType<ElementEditorBase>().ToList();
+        Assert.Equal(new[] { "min_interval", "max_interval", "timeout.attempts", "timeout.mode" }, elements.Select(e => e.ElementName));
+        ((NumericUpDown)elements[1].EditControl).Value = 0x30;
+        ((ComboBox)elements[3].EditControl).SelectedIndex = 1;
+        Click("buttonSet");
+        Choose("CHANNEL_MAP");
+        Click("buttonAddKey");
+        Click("buttonAddValue");
+        Type(ValueEditors[0], "0x0F0F");
+        Type(ValueEditors[1], "0x10000");
+        List<string> errors = new List<string>();
+        Run(() => Button("buttonSet").PerformClick(), (f, t) =>
+        {
+            errors.AddRange(All(f).OfType<TextBox>().SelectMany(b => b.Lines));
+            return DialogResult.OK;
+        });
+        Assert.Contains("Element[1] 0x10000 is outside 0 .. 65535", errors);
+        Type(ValueEditors[1], "0xF0");
+        Click("buttonSet");
+
+        foreach (string[] key in typed)
+        {
+            Assert.Equal(key[2], Stored(key[0], LayerIndex.Layer2));
+        }
+        Assert.Equal("RADIO_MODE = HIGH_POWER", Stored("RADIO_MODE", LayerIndex.Layer2));
+        Assert.Equal("SNIFF_PARAMS = { 0x0002, 0x0030, { 0x1, ON } }", Stored("SNIFF_PARAMS", LayerIndex.Layer2));
+        Assert.Equal("CHANNEL_MAP = { 0x0F0F, 0x00F0 }", Stored("CHANNEL_MAP", LayerIndex.Layer2));
+    }
+
+    [Fact]
+    public void RawTextIsEditedAndSet()
+    {
+        Start();
+        Choose("CHANNEL_MAP");
+        Menu("View", "Raw Editor").PerformClick();
+        Click("buttonAddKey");
+        TextBox raw = Field<TextBox>(Editor, "textBoxRaw");
+        Assert.True(raw.Visible);
+        raw.Text = "{ 0x1, 0x2," + Environment.NewLine + "0x3 }";
+        Assert.Empty(Click("buttonSet"));
+        Assert.Equal("CHANNEL_MAP = { 0x1, 0x2, 0x3 }", Stored("CHANNEL_MAP", LayerIndex.Layer2));
+    }
+
+    [Fact]
+    public void KeysAreAddedInheritedAndDeletedWhereTheyCanBeChanged()
+    {
+        Start();
+        Choose("TX_POWER_OFFSET");
+        Assert.True(Button("buttonInheritKey").Enabled);
+        Click("buttonInheritKey");
+        Assert.Equal("TX_POWER_OFFSET = -4", Stored("TX_POWER_OFFSET", LayerIndex.Layer2));
+        Assert.Equal(new[] { "Delete key from layer 'Layer2'?" }, Click("buttonDeleteKey", DialogResult.No));
+        Assert.NotEmpty(Stored("TX_POWER_OFFSET", LayerIndex.Layer2));
+        Click("buttonDeleteKey");
+        Assert.Empty(Stored("TX_POWER_OFFSET", LayerIndex.Layer2));
+        Assert.True(Field<Label>(Editor, "labelAddValue").Visible);
+
+        Choose("PAIRING_KEY");
+        Assert.False(Button("buttonInheritKey").Enabled);
+        Click("buttonAddKey");
+        Assert.True(Button("buttonSet").Enabled);
+
+        Choose("BD_ADDR");
+        Assert.False(Button("buttonAddKey").Enabled);
+        Layer("Factory");
+        Choose("MAX_CONNECTIONS");
+        Assert.False(Button("buttonAddKey").Enabled || Button("buttonInheritKey").Enabled);
+    }
+
+    [Fact]
+    public void ArrayValuesAreAddedAndDeletedWithinTheirLength()
+    {
+        Start();
+        Choose("CHANNEL_MAP");
+        Click("buttonAddKey");
+        for (int count = 1; count < 5; count++)
+        {
+            Assert.True(Button("buttonAddValue").Enabled);
+            Click("buttonAddValue");
+        }
+        Assert.Equal(5, ValueEditors.Count);
+        Assert.False(Button("buttonAddValue").Enabled);
+        Click("buttonDeleteValue", DialogResult.No);
+        Assert.Equal(5, ValueEditors.Count);
+        for (int count = 5; count > 1; count--)
+        {
+            Assert.Equal(new[] { "Delete value from layer 'Layer2'?" }, Click("buttonDeleteValue"));
+        }
+        Assert.Single(ValueEditors);
+        Assert.False(Button("buttonDeleteValue").Enabled);
+    }
+
+    [Fact]
+    public void TheIndexEditorsChooseTheValueShown()
+    {
+        Preset("BUTTON_EVENT", LayerIndex.Layer2, "0x5", 0, 0);
+        Preset("BUTTON_EVENT", LayerIndex.Layer2, "0x12", 1, 2);
+        Start();
+        Choose("BUTTON_EVENT");
+        Assert.Equal("0x5", ValueEditors.Single().EditControl.Text);
+        Control indexes = Field<SplitContainer>(Editor, "splitContainerEditor").Panel1;
+        ComboBox button = All(indexes).OfType<ComboBox>().Single();
+        NumericUpDown slot = All(indexes).OfType<NumericUpDown>().Single();
+        button.SelectedIndex = 1;
+        slot.Value = 2;
+        Assert.Equal("0x12", ValueEditors.Single().EditControl.Text);
+        button.SelectedIndex = 0;
+        slot.Value = 0;
+        Assert.Equal("0x5", ValueEditors.Single().EditControl.Text);
+    }
+}
