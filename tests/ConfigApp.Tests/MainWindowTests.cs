@@ -266,4 +266,97 @@ public class MainWindowTests : IDisposable
         slot.Value = 0;
         Assert.Equal("0x5", ValueEditors.Single().EditControl.Text);
     }
+
+    [Fact]
+    public void ThePowerTableEditsAreSetAndReadBack()
+    {
+        Start();
+        Choose("TX_POWER_TABLE");
+        Click("buttonAddKey");
+        StructEditorPowerTable table = All(ValueEditors.Single()).OfType<StructEditorPowerTable>().Single();
+        Func<string, Control> edit = name => Field<EditorBase>(table, name).EditControl;
+        ((ComboBox)edit("enumComboBasicAttenuation")).SelectedIndex = 1;
+        ((NumericUpDown)edit("numberUpDownBasicQPAC")).Value = 7;
+        ((ComboBox)edit("enumComboEnhAttenuation")).SelectedIndex = 1;
+        ((NumericUpDown)edit("numberUpDownEnhQPAC")).Value = 8;
+        Field<CheckBox>(table, "checkBoxEnhPulseShaping").Checked = true;
+        ((NumericUpDown)edit("numberUpDownEnhPreDistort")).Value = 9;
+        Field<CheckBox>(table, "checkBoxEnhInhibitBR").Checked = true;
+        ((NumericUpDown)edit("numberUpDownTxdBm")).Value = -5;
+        Assert.Empty(Click("buttonSet"));
+        Assert.Equal("TX_POWER_TABLE = { { { 0x04, 0x07 }, { 0x04, 0x08, 0x01, 0x01, 0x09, 0x02 }, -5 } }", Stored("TX_POWER_TABLE", LayerIndex.Layer2));
+    }
+
+    [Fact]
+    public void LeavingAnUnsavedEditAsksToDiscardIt()
+    {
+        Preset("MAX_CONNECTIONS", LayerIndex.Layer2, "5");
+        Start();
+        Choose("MAX_CONNECTIONS");
+        Type(ValueEditors.Single(), "6");
+        Assert.Equal(new[] { "Edit is still in progress. Discard changes?" }, Choose("RADIO_MODE", DialogResult.No));
+        Assert.Equal("1 (0x0001) : Maximum connections", Field<Label>(Editor, "labelValueName").Text);
+        Assert.Equal("MAX_CONNECTIONS", Field<AdvTree>(mWindow, "mKeyList").SelectedNode.Cells[1].Text);
+        Assert.Single(Choose("RADIO_MODE", DialogResult.Yes));
+        Assert.Equal("4 (0x0004) : Radio mode", Field<Label>(Editor, "labelValueName").Text);
+        Assert.Equal("MAX_CONNECTIONS = 5", Stored("MAX_CONNECTIONS", LayerIndex.Layer2));
+    }
+
+    [Fact]
+    public void TheKeyListSortsByEachColumnBothWays()
+    {
+        Start();
+        foreach (KeyColumn column in Enum.GetValues(typeof(KeyColumn)))
+        {
+            StringComparer order = column == KeyColumn.Name ? StringComparer.CurrentCultureIgnoreCase : StringComparer.CurrentCulture;
+            List<string> texts = KeyNodes.Select(n => n.Cells[(int)column].Text).ToList();
+            Menu("Sort", "Sort by " + column).PerformClick();
+            Assert.Equal(texts.OrderBy(t => t, order), KeyNodes.Select(n => n.Cells[(int)column].Text));
+            Menu("Sort", "Sort by " + column).PerformClick();
+            Assert.Equal(texts.OrderByDescending(t => t, order), KeyNodes.Select(n => n.Cells[(int)column].Text));
+        }
+    }
+
+    [Fact]
+    public void CreateStoreMakesTheStoreValuesAreWrittenToAndCancelMakesNone()
+    {
+        Start();
+        Run(() => Menu("File", "Create Store...").PerformClick(), (dialog, text) =>
+        {
+            Field<ComboBox>(dialog, "comboBoxStoreLocation").SelectedIndex = 1;
+            Field<NumericUpDown>(dialog, "numberUpDownStoreId").Value = 0x1002;
+            Field<NumericUpDown>(dialog, "numericUpDownStoreSize").Value = 2048;
+            return DialogResult.OK;
+        });
+        Run(() => Menu("File", "Create Store...").PerformClick(), (dialog, text) => DialogResult.Cancel);
+        KeyStore store = Facade().Stores.Single();
+        Assert.Equal(new object[] { DeviceNvsTypes.NVS_STORE_TYPE_MTP, 0x1002, 2048, 0 }, new object[] { store.Location, store.Id, store.SizeInBytes, store.LinkedApplicationId });
+
+        Choose("MAX_CONNECTIONS");
+        Click("buttonAddKey");
+        Type(ValueEditors.Single(), "4");
+        Click("buttonSet");
+        Assert.Contains(File.ReadAllLines(mStore), line => line.StartsWith("1/1/2/\t4") && line.EndsWith("\t4098"));
+    }
+
+    [Fact]
+    public void TheLogViewerShowsTheLogClearsItAndHides()
+    {
+        using ((MessageHandler)typeof(MainForm).Assembly.GetType("TELDEDOR.HostTools.ConfigApp.Program").GetMethod("StartLog", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).Invoke(null, null))
+        {
+            Start();
+            Menu("View", "Log").PerformClick();
+            Log4NetSimpleViewer viewer = Field<Log4NetSimpleViewer>(mWindow, "mLogViewer");
+            MessageHandler.StatusInfo("store made");
+            Pump(1200);
+            TextBox log = Field<TextBox>(viewer, "textBox1");
+            Assert.Contains("INFO  Info: store made", log.Text);
+            Field<Button>(viewer, "buttonClearLog").PerformClick();
+            Assert.Empty(log.Text);
+            viewer.Close();
+            Assert.False(viewer.Visible);
+            Assert.False(Field<System.Threading.Thread>(viewer, "logWatcher").IsAlive);
+            mWindow.Close();
+        }
+    }
 }
