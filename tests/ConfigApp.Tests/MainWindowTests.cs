@@ -84,6 +84,26 @@ public class MainWindowTests : IDisposable
         return Run(() => Button(button).PerformClick(), (f, t) => answer);
     }
 
+    /// <summary>Chooses the key, adds it to the layer and types the text as its value.</summary>
+    private void AddValue(string name, string text)
+    {
+        Choose(name);
+        Click("buttonAddKey");
+        Type(ValueEditors[0], text);
+    }
+
+    /// <summary>Clicks Set; the lines of the error message that it shows.</summary>
+    private List<string> SetErrors()
+    {
+        List<string> errors = new List<string>();
+        Run(() => Button("buttonSet").PerformClick(), (f, t) =>
+        {
+            errors.AddRange(All(f).OfType<TextBox>().SelectMany(b => b.Lines));
+            return DialogResult.OK;
+        });
+        return errors;
+    }
+
     private ToolStripMenuItem Menu(params string[] path)
     {
         ToolStripItemCollection items = mWindow.MainMenuStrip.Items;
@@ -145,9 +165,7 @@ public class MainWindowTests : IDisposable
         };
         foreach (string[] key in typed)
         {
-            Choose(key[0]);
-            Click("buttonAddKey");
-            Type(ValueEditors[0], key[1]);
+            AddValue(key[0], key[1]);
             Assert.Empty(Click("buttonSet"));
         }
         Choose("RADIO_MODE");
@@ -166,13 +184,7 @@ public class MainWindowTests : IDisposable
         Click("buttonAddValue");
         Type(ValueEditors[0], "0x0F0F");
         Type(ValueEditors[1], "0x10000");
-        List<string> errors = new List<string>();
-        Run(() => Button("buttonSet").PerformClick(), (f, t) =>
-        {
-            errors.AddRange(All(f).OfType<TextBox>().SelectMany(b => b.Lines));
-            return DialogResult.OK;
-        });
-        Assert.Contains("Element[1] 0x10000 is outside 0 .. 65535", errors);
+        Assert.Contains("Element[1] 0x10000 is outside 0 .. 65535", SetErrors());
         Type(ValueEditors[1], "0xF0");
         Click("buttonSet");
 
@@ -332,9 +344,7 @@ public class MainWindowTests : IDisposable
         KeyStore store = Facade().Stores.Single();
         Assert.Equal(new object[] { DeviceNvsTypes.NVS_STORE_TYPE_MTP, 0x1002, 2048, 0 }, new object[] { store.Location, store.Id, store.SizeInBytes, store.LinkedApplicationId });
 
-        Choose("MAX_CONNECTIONS");
-        Click("buttonAddKey");
-        Type(ValueEditors.Single(), "4");
+        AddValue("MAX_CONNECTIONS", "4");
         Click("buttonSet");
         Assert.Contains(File.ReadAllLines(mStore), line => line.StartsWith("1/1/2/\t4") && line.EndsWith("\t4098"));
     }
@@ -357,6 +367,26 @@ public class MainWindowTests : IDisposable
             Assert.False(viewer.Visible);
             Assert.False(Field<System.Threading.Thread>(viewer, "logWatcher").IsAlive);
             mWindow.Close();
+        }
+    }
+
+    [Fact]
+    public void ValuesThatBreakTheirKeysRulesAreRefused()
+    {
+        Start();
+        var refused = new[]
+        {
+            new[] { "MAX_CONNECTIONS", "9", "9 is outside 1 .. 7" },
+            new[] { "TX_POWER_OFFSET", "x", "'x' is not a number" },
+            new[] { "DEVICE_NAME", "", "Length 0 is outside 1 .. 32" },
+            new[] { "PAIRING_KEY", "0G", "'0G' is not a hex byte" },
+        };
+        foreach (string[] key in refused)
+        {
+            AddValue(key[0], key[1]);
+            Assert.Contains(key[2], SetErrors());
+            Assert.Empty(Stored(key[0], LayerIndex.Layer2));
+            Click("buttonDeleteKey");
         }
     }
 }
