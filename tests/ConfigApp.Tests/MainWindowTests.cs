@@ -33,6 +33,13 @@ public class MainWindowTests : IDisposable
         Pump(100);
     }
 
+    /// <summary>Closes the main window and starts the program again over the same key store.</summary>
+    private void Restart()
+    {
+        Dispose();
+        Start();
+    }
+
     public void Dispose()
     {
         if (mWindow != null)
@@ -195,6 +202,9 @@ public class MainWindowTests : IDisposable
         Assert.Equal("RADIO_MODE = HIGH_POWER", Stored("RADIO_MODE", LayerIndex.Layer2));
         Assert.Equal("SNIFF_PARAMS = { 0x0002, 0x0030, { 0x1, ON } }", Stored("SNIFF_PARAMS", LayerIndex.Layer2));
         Assert.Equal("CHANNEL_MAP = { 0x0F0F, 0x00F0 }", Stored("CHANNEL_MAP", LayerIndex.Layer2));
+        Restart();
+        Choose("CHANNEL_MAP");
+        Assert.Equal(new[] { "0xF0F", "0xF0" }, ValueEditors.Select(e => e.EditControl.Text));
     }
 
     [Fact]
@@ -297,6 +307,12 @@ public class MainWindowTests : IDisposable
         ((NumericUpDown)edit("numberUpDownTxdBm")).Value = -5;
         Assert.Empty(Click("buttonSet"));
         Assert.Equal("TX_POWER_TABLE = { { { 0x04, 0x07 }, { 0x04, 0x08, 0x01, 0x01, 0x09, 0x02 }, -5 } }", Stored("TX_POWER_TABLE", LayerIndex.Layer2));
+        Restart();
+        Choose("TX_POWER_TABLE");
+        table = All(ValueEditors.Single()).OfType<StructEditorPowerTable>().Single();
+        Assert.Equal(new object[] { "More", 8m, true, true, false, -5m },
+            new object[] { edit("enumComboEnhAttenuation").Text, ((NumericUpDown)edit("numberUpDownEnhQPAC")).Value, Field<CheckBox>(table, "checkBoxEnhPulseShaping").Checked,
+                Field<CheckBox>(table, "checkBoxEnhInhibitBR").Checked, Field<CheckBox>(table, "checkBoxEnhInhibitEDR").Checked, ((NumericUpDown)edit("numberUpDownTxdBm")).Value });
     }
 
     [Fact]
