@@ -195,24 +195,25 @@ int uetGetPtFwBuildInfo(void *handle, const char *file, uint16_t *length, char *
     return copy_info(e, info, length, buffer);
 }
 
-int uetGetPtFwBuildId(void *handle, const char *file, uint16_t *id)
+/* A decimal field ("name=") of the build information of a ptest firmware file. */
+static int ptest_number(void *handle, const char *file, const char *name, uint16_t *value)
 {
     char info[128];
     ENGINE(handle);
     if (ptest_info(e, file, info, sizeof info))
         return ERR;
-    *id = (uint16_t)field(info, "build=", 10);
+    *value = (uint16_t)field(info, name, 10);
     return ok(e);
+}
+
+int uetGetPtFwBuildId(void *handle, const char *file, uint16_t *id)
+{
+    return ptest_number(handle, file, "build=", id);
 }
 
 int uetGetPtFwCsVersion(void *handle, const char *file, uint16_t *version)
 {
-    char info[128];
-    ENGINE(handle);
-    if (ptest_info(e, file, info, sizeof info))
-        return ERR;
-    *version = (uint16_t)field(info, "cs=", 10);
-    return ok(e);
+    return ptest_number(handle, file, "cs=", version);
 }
 
 int uetGetPtFwApiVersion(void *handle, uint32_t *version)
