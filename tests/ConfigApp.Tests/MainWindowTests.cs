@@ -222,6 +222,46 @@ public class MainWindowTests : IDisposable
     }
 
     [Fact]
+    public void RawTextThatDoesNotParseOrIsOutOfRangeIsRefusedWithItsReason()
+    {
+        Start();
+        Choose("CHANNEL_MAP");
+        Menu("View", "Raw Editor").PerformClick();
+        var refused = new[]
+        {
+            new[] { "CHANNEL_MAP", "0x1111, 0x2222", "CHANNEL_MAP: Invalid array format" },
+            new[] { "SNIFF_PARAMS", "{ 0x0320, 0x0640 }", "SNIFF_PARAMS: \"{ 0x0320, 0x0640 }\" is not a valid value" },
+            new[] { "PAIRING_KEY", "01 23", "PAIRING_KEY: \"01 23\" is not a valid value" },
+            new[] { "MAX_CONNECTIONS", "99", "MAX_CONNECTIONS: 99 is outside 1 .. 7" },
+        };
+        foreach (string[] key in refused)
+        {
+            Choose(key[0], DialogResult.Yes);
+            Click("buttonAddKey");
+            Field<TextBox>(Editor, "textBoxRaw").Text = key[1];
+            Assert.Contains(key[2], SetErrors());
+            Assert.Empty(Stored(key[0], LayerIndex.Layer2));
+        }
+        Run(() => Menu("View", "Raw Editor").PerformClick(), (f, t) => DialogResult.Yes);
+        Assert.False(Field<TextBox>(Editor, "textBoxRaw").Visible);
+    }
+
+    [Fact]
+    public void ThePowerTableIsSetUnchangedInRawTextAndReadBack()
+    {
+        Preset("TX_POWER_TABLE", LayerIndex.Layer2, "{ { { 1, 2 }, { 3, 4, 1, 5, 6, 0 }, -10 } }");
+        Start();
+        Choose("TX_POWER_TABLE");
+        Menu("View", "Raw Editor").PerformClick();
+        Assert.Contains("/* TX_POWER_TABLE */", Field<TextBox>(Editor, "textBoxRaw").Text);
+        Assert.Empty(Click("buttonSet"));
+        Restart();
+        Choose("TX_POWER_TABLE");
+        StructEditorPowerTable table = All(ValueEditors.Single()).OfType<StructEditorPowerTable>().Single();
+        Assert.Equal(-10m, ((NumericUpDown)Field<EditorBase>(table, "numberUpDownTxdBm").EditControl).Value);
+    }
+
+    [Fact]
     public void KeysAreAddedInheritedAndDeletedWhereTheyCanBeChanged()
     {
         Start();

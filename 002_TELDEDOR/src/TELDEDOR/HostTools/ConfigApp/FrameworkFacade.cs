@@ -15,7 +15,8 @@ namespace TELDEDOR.HostTools.ConfigApp
     /// lasts between runs, with the key stores made on the device and the store each value is
     /// kept in. Values go in and out as HtfText: GetValue and GetDefault give
     /// "NAME = value", SetValue takes the value alone and deletes on empty text. A value that does
-    /// not parse is refused, with its reason left as the framework's last error.
+    /// not parse, or holds a number outside its range, is refused, with its reason left as the
+    /// framework's last error.
     /// </summary>
     public class FrameworkFacade
     {
@@ -210,10 +211,16 @@ namespace TELDEDOR.HostTools.ConfigApp
             else
             {
                 KeyValuePair<string, object> lParsed;
+                string lError = null;
                 if (!new HtfText(lMetadata).Deserialize(lMetadata.Name + " = " + htfText, out lParsed))
                 {
                     Exception lReason = lParsed.Value as Exception;
-                    MessageHandler.SetErrorMsg(0, lMetadata.Name + ": " + (lReason != null ? lReason.Message : "\"" + htfText + "\" is not a valid value"));
+                    lError = lReason != null ? lReason.Message : "\"" + htfText + "\" is not a valid value";
+                }
+                lError = lError ?? RangeError(lMetadata, lParsed.Value);
+                if (lError != null)
+                {
+                    MessageHandler.SetErrorMsg(0, lMetadata.Name + ": " + lError);
                     return false;
                 }
                 mValues[lKey] = htfText;
@@ -221,6 +228,27 @@ namespace TELDEDOR.HostTools.ConfigApp
             }
             Save();
             return true;
+        }
+
+        /// <summary>
+        /// Why a parsed value breaks its key's range: a number, or an array element's or a
+        /// structure field's number, outside its Min..Max; null where none is.
+        /// </summary>
+        private static string RangeError(Metadata metadata, object value)
+        {
+            object[] lElements = value as object[];
+            Dictionary<string, object> lFields = value as Dictionary<string, object>;
+            if (lElements != null)
+            {
+                return lElements.Select(e => RangeError(metadata, ((KeyValuePair<string, object>)e).Value)).FirstOrDefault(e => e != null);
+            }
+            if (lFields != null)
+            {
+                return metadata.Details.StructFields.Select(f => RangeError(f.MetaData, lFields[f.MetaData.Name])).FirstOrDefault(e => e != null);
+            }
+            return metadata.MetadataType == MetadataTypes.Simple && (value is ulong || value is long)
+                ? metadata.RangeError(Convert.ToDecimal(value, CultureInfo.InvariantCulture), value)
+                : null;
         }
 
         /// <summary>Makes a key store at the location on the device, and writes the key store file.</summary>

@@ -11,8 +11,8 @@ namespace TELDEDOR.HostTools.ConfigApp
     /// <summary>
     /// Converts one configuration key between its value form and editable text. Values travel as
     /// KeyValuePair&lt;string, object&gt;, where the key is the metadata name. A failure can be
-    /// carried as an Exception in the value slot rather than thrown, so callers must check the
-    /// returned bool and the value type.
+    /// carried as an Exception in the value slot rather than thrown, and then the returned bool
+    /// is false, so callers must check it.
     /// </summary>
     public class HtfText
     {
@@ -686,8 +686,8 @@ namespace TELDEDOR.HostTools.ConfigApp
 
             /// <summary>
             /// The text must be bracketed. The bytes are hex separated by spaces, and repeated
-            /// spaces are allowed. If the brackets are missing, value stays null, yet the method
-            /// still returns true.
+            /// spaces are allowed. If the brackets are missing, value stays null and the method
+            /// returns false.
             /// </summary>
             private bool ParseOctetString(string text, out object value)
             {
@@ -730,6 +730,8 @@ namespace TELDEDOR.HostTools.ConfigApp
                 else
                 {
                     MessageHandler.DebugBasicFormat(CultureInfo.InvariantCulture, "Invalid octet string format\n{0}", text);
+
+                    bRetVal = false;
                 }
 
                 MessageHandler.DebugExit(bRetVal);
@@ -1722,22 +1724,15 @@ namespace TELDEDOR.HostTools.ConfigApp
                         {
                             case MetadataTypes.Simple:
                             case MetadataTypes.Enum:
+                            case MetadataTypes.Structure:
                                 {
                                     KeyValuePair<string, object> elementValue;
 
                                     // A failure in any one item makes the whole result false, but
                                     // the item is still added so that positions stay aligned.
+                                    // SimpleElement removes a structure's block comments before
+                                    // StructureElement splits it into fields.
                                     bRetVal &= new SimpleElement(mMetadata, 0).Deserialize(elementText, out elementValue);
-
-                                    objList.Add(elementValue);
-                                }
-                                break;
-
-                            case MetadataTypes.Structure:
-                                {
-                                    KeyValuePair<string, object> elementValue;
-
-                                    bRetVal &= new StructureElement(mMetadata).Deserialize(elementText, out elementValue);
 
                                     objList.Add(elementValue);
                                 }
@@ -1758,6 +1753,8 @@ namespace TELDEDOR.HostTools.ConfigApp
                 else
                 {
                     MessageHandler.DebugBasicFormat(CultureInfo.InvariantCulture, "Invalid array format\n{0}", text);
+
+                    bRetVal = false;
 
                     value = new KeyValuePair<string, object>(mMetadata.Name,
                         new Exception(string.Format(CultureInfo.InvariantCulture, "Invalid array format\n{0}", text)));
@@ -2010,6 +2007,8 @@ namespace TELDEDOR.HostTools.ConfigApp
                 else
                 {
                     MessageHandler.DebugBasicFormat(CultureInfo.InvariantCulture, "Invalid structure format\n{0}", text);
+
+                    bRetVal = false;
 
                     value = new KeyValuePair<string, object>(mMetadata.Name,
                         new Exception(string.Format(CultureInfo.InvariantCulture, "Invalid structure format\n{0}", text)));

@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Globalization;
 
 namespace TELDEDOR.Hyd.ConfigurationTools
 {
@@ -138,6 +139,17 @@ namespace TELDEDOR.Hyd.ConfigurationTools
         public int NumIndexes
         {
             get { return TableIndexes.Count; }
+        }
+
+        /// <summary>
+        /// The one range rule for numbers, of the typed editor and of the framework: why the
+        /// number, shown as shown, is not within Min..Max, or null where it is.
+        /// </summary>
+        public string RangeError(decimal number, object shown)
+        {
+            return number < Min || number > Max
+                ? string.Format(CultureInfo.InvariantCulture, "{0} is outside {1} .. {2}", shown, Min, Max)
+                : null;
         }
     }
 

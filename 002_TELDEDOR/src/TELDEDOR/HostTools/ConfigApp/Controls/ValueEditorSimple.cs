@@ -137,10 +137,7 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                     lNumber = decimal.MinValue;
                     lError = string.Format(CultureInfo.InvariantCulture, "'{0}' is not a number", lText);
                 }
-                if (lError == null && (lNumber < mMetadata.Min || lNumber > mMetadata.Max))
-                {
-                    lError = string.Format(CultureInfo.InvariantCulture, "{0} is outside {1} .. {2}", lText, mMetadata.Min, mMetadata.Max);
-                }
+                lError = lError ?? mMetadata.RangeError(lNumber, lText);
                 if (lError == null)
                 {
                     mValue = IsSigned ? (object)(long)lNumber : (ulong)lNumber;
