@@ -148,7 +148,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
         private short mMaxWhiteListEnt;
         private short mMaxCOC;
         private short mHeapExtSize;
-        private short mMpsSize;
+        private int mMpsSize;
         private bool mDataRam;
         /// <summary>
         /// Replaced by flashDetail[...].size whenever a flash part is selected; it is 0 for No
@@ -467,7 +467,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
 
                         if (storeLine.Contains("APP_L2CAP_MPS"))
                         {
-                            this.numUpDownMpsSize.Value = Convert.ToInt16(match.Groups[3].Value);
+                            this.numUpDownMpsSize.Value = Convert.ToInt32(match.Groups[3].Value);
                         }
 
                         if (storeLine.Contains("APP_HEAP_SIZE"))
@@ -1915,7 +1915,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
         private void mpsSizeNumericUpDown_ValueChanged(object sender, System.EventArgs e)
         {
             MessageHandler.DebugEntry();
-            mMpsSize = Convert.ToInt16(this.numUpDownMpsSize.Value);
+            mMpsSize = Convert.ToInt32(this.numUpDownMpsSize.Value);
             mPageEdited = true;
             UpdateMemoryTab();
             UpdateStoreTab();

@@ -35,10 +35,10 @@ namespace TELDEDOR.HostTools.MemConfigApp
             // The controls are created here, so this must run before SetDefaults touches them.
             InitializeComponent();
 
-            SetDefaults();
-            // This list must be assigned before UpdateStoreId, which loops over it. A null list
-            // throws there.
+            // This list must be assigned before UpdateStoreId, which loops over it, and which
+            // the store type's change in SetDefaults already runs. A null list throws there.
             mStoreList = aStoreList;
+            SetDefaults();
 
             UpdateControl();
             // Replaces the default ID of 100 with a suggested free ID, or with 1 for the first APP
@@ -256,6 +256,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             
             mStoreType = cmbBoxStoreType.Text;
             UpdateControl();
+            UpdateStoreId();
 
             MessageHandler.DebugExit ();
         }

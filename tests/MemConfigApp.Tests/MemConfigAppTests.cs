@@ -142,6 +142,31 @@ public class MemConfigAppTests
     }
 
     [Fact]
+    public void WithNoAppStoreTheIdIsFixedForAnAppStoreOnlyAndAConfStoreIsAdded()
+    {
+        MemConfigAppUI app = Load();
+        AdvTree table = Get<AdvTree>(app, "tblStore");
+        table.SelectedNode = table.Nodes[0];
+        Call(app, "deleteRow_Click", null, EventArgs.Empty);
+        var locked = new System.Collections.Generic.List<bool>();
+        Run(() => Call(app, "addrow_Click", null, EventArgs.Empty), (form, text) =>
+        {
+            if (form is formStoreEditor)
+            {
+                NumericUpDown id = Field<NumericUpDown>(form, "numUpDownStoreId");
+                locked.Add(!id.Enabled && id.Value == 1);
+                Field<ComboBox>(form, "cmbBoxStoreType").Text = "CONF";
+                locked.Add(!id.Enabled);
+                id.Value = 4;
+            }
+            return DialogResult.OK;
+        });
+
+        Assert.Equal(new[] { true, false }, locked);
+        Assert.Equal("FLASH,CONF,4,8192,False,", Rows(app).Last());
+    }
+
+    [Fact]
     public void DeleteDragAndHoverWorkOnTheRows()
     {
         MemConfigAppUI app = Load();
@@ -184,6 +209,12 @@ public class MemConfigAppTests
         Assert.Equal(new[] { "Insufficient RAM, consider enabling Data RAM: \"Single Bank\"" }, messages);
         Assert.Equal(100, bar.Value);
         Assert.Equal("ERROR (" + (2 * 64 + 7000) * 100 / 6188 + "%)", Get<Label>(app, "lblAppRamSize").Text);
+
+        Run(() => Get<NumericUpDown>(app, "numUpDownMpsSize").Value = 40000);
+        Assert.Equal("ERROR (" + (2 * 64 + 40000) * 100 / 6188 + "%)", Get<Label>(app, "lblAppRamSize").Text);
+        Call(app, "applyButton_Click", null, EventArgs.Empty);
+        Run(() => app = Load());
+        Assert.Equal(40000, Get<NumericUpDown>(app, "numUpDownMpsSize").Value);
     }
 
     [Fact]
