@@ -147,8 +147,8 @@ Public Class Truetest
     Public Declare Function radiotestPcmExtLbIf Lib "TestEngine.dll" (ByVal handle As UInteger, ByVal pcmMode As UShort, ByVal pcmInterface As UShort) As Integer
     Public Declare Function radiotestStereoCodecLB Lib "TestEngine.dll" (ByVal handle As UInteger, ByVal sampleRate As UShort, ByVal route As UShort) As Integer
     Public Declare Function radiotestPcmTone Lib "TestEngine.dll" (ByVal handle As UInteger, ByVal frequency As UShort, ByVal amplitude As UShort, ByVal dcOffset As Short) As Integer
-    Public Declare Function radiotestPcmToneIf Lib "TestEngine.dll" (ByVal handle As UInteger, ByVal frequency As UShort, ByVal amplitude As UShort, ByVal dcOffset As UShort, ByVal pcmInterface As UShort) As Integer
-    Public Declare Function radiotestPcmToneStereo Lib "TestEngine.dll" (ByVal handle As UInteger, ByVal frequency As UShort, ByVal amplitude As UShort, ByVal dcOffset As UShort, ByVal channel As UShort) As Integer
+    Public Declare Function radiotestPcmToneIf Lib "TestEngine.dll" (ByVal handle As UInteger, ByVal frequency As UShort, ByVal amplitude As UShort, ByVal dcOffset As Short, ByVal pcmInterface As UShort) As Integer
+    Public Declare Function radiotestPcmToneStereo Lib "TestEngine.dll" (ByVal handle As UInteger, ByVal frequency As UShort, ByVal amplitude As UShort, ByVal dcOffset As Short, ByVal channel As UShort) As Integer
     Public Declare Function radiotestPcmTimingIn Lib "TestEngine.dll" (ByVal handle As UInteger, ByVal pio As UShort, ByVal mode As UShort) As Integer
     Public Declare Function radiotestPcmTimingInIf Lib "TestEngine.dll" (ByVal handle As UInteger, ByVal pio As UShort, ByVal mode As UShort, ByVal pcmInterface As UShort) As Integer
     Public Declare Function radiotestCtsRtsLb Lib "TestEngine.dll" (ByVal handle As UInteger) As Integer

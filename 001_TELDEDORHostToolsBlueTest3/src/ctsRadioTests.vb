@@ -913,10 +913,10 @@ Public Class pcmToneHydTest
     End Sub
 
     Public Overrides Function PerformTest() As Integer
-        ' &HDEAD takes the DC offset position; Parameters(2) here is Interface, not DC offset.
+        ' &HDEADS (the bits of &HDEAD as a Short) takes the DC offset position; Parameters(2) here is Interface, not DC offset.
         Return TestEngine.radiotestPcmToneIf(TestEngine.truetest_handle, _
             Parameters(0).Value, Parameters(1).Value, _
-            &HDEAD, Parameters(2).Value)
+            &HDEADS, Parameters(2).Value)
     End Function
 
 End Class
@@ -953,9 +953,9 @@ Public Class pcmToneStereoHydTest
     End Sub
 
     Public Overrides Function PerformTest() As Integer
-        ' &HDEAD takes the DC offset position; Parameters(2) here is Channel.
+        ' &HDEADS (the bits of &HDEAD as a Short) takes the DC offset position; Parameters(2) here is Channel.
         Return TestEngine.radiotestPcmToneStereo(TestEngine.truetest_handle, _
-            Parameters(0).Value, Parameters(1).Value, &HDEAD, Parameters(2).Value)
+            Parameters(0).Value, Parameters(1).Value, &HDEADS, Parameters(2).Value)
     End Function
 
 End Class

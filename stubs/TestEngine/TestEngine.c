@@ -336,6 +336,9 @@ int radiotestTxstart(uint32_t h, uint16_t freq, uint16_t int_pa, uint16_t ext_pa
     return start(e, TX, freq);
 }
 
+/* A country code picks the middle of its band: 0 is the full 79-channel band. */
+static uint16_t country_freq(uint16_t country) { return country == 0 ? 2441 : 2454; }
+
 static int txdata(uint32_t h, uint16_t freq, uint16_t int_pa, uint16_t ext_pa)
 {
     ENGINE(h);
@@ -343,7 +346,7 @@ static int txdata(uint32_t h, uint16_t freq, uint16_t int_pa, uint16_t ext_pa)
     return start(e, TX, freq);
 }
 int radiotestTxdata1(uint32_t h, uint16_t f, uint16_t i, uint16_t x) { return txdata(h, f, i, x); }
-int radiotestTxdata2(uint32_t h, uint16_t f, uint16_t i, uint16_t x) { return txdata(h, f, i, x); }
+int radiotestTxdata2(uint32_t h, uint16_t c, uint16_t i, uint16_t x) { return txdata(h, country_freq(c), i, x); }
 int radiotestTxdata3(uint32_t h, uint16_t f, uint16_t i, uint16_t x) { return txdata(h, f, i, x); }
 int radiotestTxdata4(uint32_t h, uint16_t f, uint16_t i, uint16_t x) { return txdata(h, f, i, x); }
 
@@ -361,9 +364,6 @@ static int rx(uint32_t h, enum mode mode, uint16_t freq, uint8_t hi_side, uint16
     e->atten = atten;
     return start(e, mode, freq);
 }
-
-/* A country code picks the middle of its band: 0 is the full 79-channel band. */
-static uint16_t country_freq(uint16_t country) { return country == 0 ? 2441 : 2454; }
 
 int radiotestRxstart1(uint32_t h, uint16_t f, uint8_t hs, uint16_t a) { return rx(h, RX, f, hs, a); }
 int radiotestRxstart2(uint32_t h, uint16_t f, uint8_t hs, uint16_t a, uint16_t samples) { return rx(h, RX, f, hs, a); }
@@ -504,8 +504,8 @@ int radiotestPcmLbIf(uint32_t h, uint16_t mode, uint16_t iface) { return audio(h
 int radiotestPcmExtLbIf(uint32_t h, uint16_t mode, uint16_t iface) { return audio(h, iface <= 3); }
 int radiotestStereoCodecLB(uint32_t h, uint16_t rate, uint16_t route) { return audio(h, rate >= 8000 && route <= 3); }
 int radiotestPcmTone(uint32_t h, uint16_t freq, uint16_t ampl, int16_t dc) { return audio(h, freq <= 5 && ampl <= 8); }
-int radiotestPcmToneIf(uint32_t h, uint16_t freq, uint16_t ampl, uint16_t dc, uint16_t iface) { return audio(h, freq <= 5 && ampl <= 8 && iface <= 3); }
-int radiotestPcmToneStereo(uint32_t h, uint16_t freq, uint16_t ampl, uint16_t dc, uint16_t channel) { return audio(h, freq <= 5 && ampl <= 8 && channel <= 2); }
+int radiotestPcmToneIf(uint32_t h, uint16_t freq, uint16_t ampl, int16_t dc, uint16_t iface) { return audio(h, freq <= 5 && ampl <= 8 && iface <= 3); }
+int radiotestPcmToneStereo(uint32_t h, uint16_t freq, uint16_t ampl, int16_t dc, uint16_t channel) { return audio(h, freq <= 5 && ampl <= 8 && channel <= 2); }
 int radiotestPcmTimingIn(uint32_t h, uint16_t pio, uint16_t mode) { return audio(h, pio <= 7 && mode <= 1); }
 int radiotestCtsRtsLb(uint32_t h) { return audio(h, 1); }
 

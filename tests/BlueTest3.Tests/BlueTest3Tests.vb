@@ -140,6 +140,22 @@ Public Class BlueTest3Tests
     End Sub
 
     <Fact>
+    Public Sub PcmToneTestsTakeANegativeDcOffsetAndTheHydraFormsTheirFixedOne()
+        Start("BC5")
+        Assert.Contains("Radio Test PCM TONE successful", RunTest("PCM TONE", "2", "6", "-100"))
+        Assert.Contains("Radio Test PCM TONE STEREO successful", RunTest("PCM TONE STEREO", "2", "6", "-100", "1"))
+        Shutdown(mApp)
+
+        Start("BC7")
+        Assert.Contains("Radio Test PCM TONE successful", RunTest("PCM TONE", "2", "6", "-100", "1"))
+        Shutdown(mApp)
+
+        Start("HYDRA")
+        Assert.Contains("Radio Test PCM TONE successful", RunTest("PCM TONE", "2", "6", "1"))
+        Assert.Contains("Radio Test PCM TONE STEREO successful", RunTest("PCM TONE STEREO", "2", "6", "1"))
+    End Sub
+
+    <Fact>
     Public Sub DeviceTestsReportWhatTheChipAnswers()
         Start("BC5")
         Assert.Contains("ENABLE DUT MODE successful (Device made connectable)", RunTest("ENABLE DUT MODE"))
