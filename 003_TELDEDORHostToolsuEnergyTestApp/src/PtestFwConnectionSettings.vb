@@ -308,6 +308,7 @@ Public Class PTestFwConnectionSettings
             TextBoxOtauAppOffset.Text = rk.GetValue(PTEST_CS_OTAU_APP_OFFSET_NAME, TextBoxOtauAppOffset.Text).ToString
             ' Stored as "True" or "False" by Boolean.ToString, which Convert.ToBoolean parses.
             mUseDefaultFlashPios = Convert.ToBoolean(rk.GetValue(PTEST_CS_FLASH_DEFAULT_PIOS_OPTION_NAME, True).ToString())
+            ChkBoxUseDefaultFlashPios.Checked = mUseDefaultFlashPios
             NumberUpDownFlashClockPio.Value = Convert.ToDecimal(rk.GetValue(PTEST_CS_FLASH_CLOCK_PIO_OPTION_NAME, NumberUpDownFlashClockPio.Value))
             NumberUpDownFlashMisoPio.Value = Convert.ToDecimal(rk.GetValue(PTEST_CS_FLASH_MISO_PIO_OPTION_NAME, NumberUpDownFlashMisoPio.Value))
             UpdateFlashPioControls()

@@ -15,7 +15,7 @@
 
 #define ERR 2
 
-typedef struct {
+typedef struct engine {
     char trans[64];
     char error[256];
     uint16_t chip_id;
@@ -35,7 +35,10 @@ typedef struct {
     uint16_t aio[4];
     uint32_t led_mask;
     uint8_t led_mode;
+    struct engine *next;          /* the engine opened before this one */
 } engine_t;
+
+static engine_t *open_engines;    /* the engines open, the newest first */
 
 static char last_error[256] = "";
 static const char *transports[][2] = { { "USB SPI (0)", "SPITRANS=USB SPIPORT=0" }, { "USB SPI (1)", "SPITRANS=USB SPIPORT=1" } };
@@ -51,7 +54,16 @@ static int fail(engine_t *e, const char *format, ...)
 
 static int ok(engine_t *e) { e->error[0] = 0; return 0; }
 
-#define ENGINE(h) engine_t *e = (engine_t *)(h); if (!e) return fail(NULL, "Invalid handle")
+/* The engine of a handle that is open, else NULL: a closed handle is refused as the engine would. */
+static engine_t *opened(void *h)
+{
+    engine_t *e;
+    for (e = open_engines; e && e != h; e = e->next)
+        ;
+    return e;
+}
+
+#define ENGINE(h) engine_t *e = opened(h); if (!e) return fail(NULL, "Invalid handle")
 
 static double ms_since(struct timespec *t)
 {
@@ -108,15 +120,26 @@ int uetOpen(const char *trans, const char *ptest, void **handle)
     e->cs_version = -1;
     e->flash_clock = 3; e->flash_miso = 4;
     e->power = e->uci ? 8 : 4;
+    e->next = open_engines;
+    open_engines = e;
     *handle = e;
     return 0;
 }
 
-int uetClose(void *handle) { ENGINE(handle); free(e); return 0; }
+int uetClose(void *handle)
+{
+    engine_t **p;
+    ENGINE(handle);
+    for (p = &open_engines; *p != e; p = &(*p)->next)
+        ;
+    *p = e->next;
+    free(e);
+    return 0;
+}
 
 const char *uetGetLastError(void *handle)
 {
-    engine_t *e = (engine_t *)handle;
+    engine_t *e = opened(handle);
     return e ? e->error : last_error;
 }
 
@@ -496,7 +519,7 @@ int uetLedSetSingle(void *handle, uint8_t pio, uint8_t mode, uint16_t interval, 
     ENGINE(handle);
     if (pio > 31)
         return fail(e, "PIO %u out of range", pio);
-    return uetLedSet(handle, pio == 0 ? 0xFFFFFFFFu : 1u << pio, mode, interval, 100);
+    return uetLedSet(handle, pio == 0 ? 0xFFFFFFFFu : 1u << pio, mode, interval, brightness);
 }
 
 /* The loopback answers on COM1 to COM9 at the baud rates the chip's UART can make. */

@@ -117,7 +117,8 @@ Public Module ModalAnswers
     Public Function RunListedTest(ByVal panel As Control, ByVal name As String, ParamArray values As String()) As String
         SelectTest(panel, name)
         For i As Integer = 0 To values.Length - 1
-            CType(Member(panel, "ArgumentEdit" & i), Control).Text = values(i)
+            ' Typed into the edit's text box, or chosen in its list, whichever it shows.
+            CType(Member(panel, "ArgumentEdit" & i), Control).Controls.Cast(Of Control)().Last(Function(c) c.Visible).Text = values(i)
         Next
         Dim before As Integer = ReportText(panel, 0).Length, beforeResults As Integer = ReportText(panel, 1).Length
         Dim messages As List(Of String) = Run(Sub() CallMember(TestList(panel), "OnDoubleClick", EventArgs.Empty), Function(form, text) DialogResult.OK)

@@ -132,6 +132,10 @@ Public Class uEnergyTestAppTests
         Assert.Contains("ptest firmware loaded", Report())
         Assert.Contains("  Build ID = 2345 (0x0929)", Report())
         Assert.Contains("  API Version = 0x00010001", Report())
+        Shutdown(mApp)
+
+        Start("101x")
+        Assert.Contains("  Using flash PIO overrides: CLOCK=5, MISO=6", Report())
     End Sub
 
     <Fact>
@@ -157,7 +161,10 @@ Public Class uEnergyTestAppTests
         RunTest("AIO SET", "2", "500")
         Assert.Contains("AIO Voltage: 500mV", RunTest("AIO GET", "2"))
         Assert.Contains("LED SET successful", RunTest("LED SET", "FF", "1", "250", "100"))
-        Assert.Contains("UART LOOPBACK successful", RunTest("UART LOOPBACK", "1", "38400"))
+        Assert.Contains("UART LOOPBACK successful", RunTest("UART LOOPBACK", "1", "115200"))
+        Dim baud As ComboBox = CType(Member(Member(mControl, "ArgumentEdit1"), "mChoice"), ComboBox)
+        Assert.True(baud.Visible)
+        Assert.Equal("115200", baud.Text)
         Shutdown(mApp)
 
         Start("102x")

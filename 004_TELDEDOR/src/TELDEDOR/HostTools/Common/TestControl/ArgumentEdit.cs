@@ -44,9 +44,11 @@ namespace TELDEDOR.HostTools.Common.TestControl
                 mEdit.Text = value == null ? string.Empty : value.Text;
                 mParameter = value;
                 mChoice.Items.Clear();
-                mChoice.Visible = value != null && value.AllowedValues != null;
-                mEdit.Visible = !mChoice.Visible;
-                if (mChoice.Visible)
+                // Visible reads false while this edit is hidden, so the choice is kept here.
+                bool lChoice = value != null && value.AllowedValues != null;
+                mChoice.Visible = lChoice;
+                mEdit.Visible = !lChoice;
+                if (lChoice)
                 {
                     foreach (long lAllowed in value.AllowedValues)
                     {
