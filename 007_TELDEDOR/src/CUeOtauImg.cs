@@ -18,7 +18,7 @@ public class CUeOtauImg : IDisposable
     }
 
     /// <summary>The layout of each supported OTAU version: image type, application size and offset in bytes.</summary>
-    private static readonly Dictionary<ushort, Tuple<ImageType, uint, uint>> sLayouts = new Dictionary<ushort, Tuple<ImageType, uint, uint>>
+    private static readonly Dictionary<ushort, Tuple<ImageType, uint, uint>> mLayouts = new Dictionary<ushort, Tuple<ImageType, uint, uint>>
     {
         { 5, Tuple.Create(ImageType.EEPROM, 0x8000u, 0x2000u) },
         { 6, Tuple.Create(ImageType.FLASH, 0x1C000u, 0x2000u) },
@@ -29,13 +29,11 @@ public class CUeOtauImg : IDisposable
     public const ushort MaxVersion = 7;
 
     /// <summary>The shared data section: the current application, the device name, the authentication key and the application table.</summary>
-    private static readonly int[] sSharedDataItemWords = { 1, 10, 8, 6 };
+    private static readonly int[] mSharedDataItemWords = { 1, 10, 8, 6 };
 
-    private ushort mVersion;
     private uint mDataOffsetWords;
     private uint mAppOffsetWords;
     private ImageType mImageType = ImageType.UNSUPPORTED;
-    private readonly List<Tuple<uint, int>> mSections = new List<Tuple<uint, int>>();
     private IntPtr mLastError = Marshal.StringToHGlobalUni(string.Empty);
 
     /// <summary>The last error as a NUL-terminated UTF-16 text that lives until the next error.</summary>
@@ -54,7 +52,7 @@ public class CUeOtauImg : IDisposable
     public static bool GetOffsets(ushort version, out ImageType type, out uint appSizeBytes, out uint appOffsetBytes)
     {
         Tuple<ImageType, uint, uint> lLayout;
-        bool lKnown = sLayouts.TryGetValue(version, out lLayout);
+        bool lKnown = mLayouts.TryGetValue(version, out lLayout);
         type = lKnown ? lLayout.Item1 : ImageType.UNSUPPORTED;
         appSizeBytes = lKnown ? lLayout.Item2 : 0;
         appOffsetBytes = lKnown ? lLayout.Item3 : 0;
@@ -77,11 +75,9 @@ public class CUeOtauImg : IDisposable
         {
             return Fail("The application must follow the shared data");
         }
-        mVersion = version;
         mDataOffsetWords = dataOffsetWords;
         mAppOffsetWords = appOffsetWords;
         mImageType = imageType;
-        mSections.Clear();
         return true;
     }
 
@@ -93,7 +89,7 @@ public class CUeOtauImg : IDisposable
             return Fail("The image is not initialised");
         }
         int lWords = 0;
-        foreach (int lItemWords in sSharedDataItemWords)
+        foreach (int lItemWords in mSharedDataItemWords)
         {
             lWords += lItemWords;
         }
@@ -101,7 +97,6 @@ public class CUeOtauImg : IDisposable
         {
             return Fail(string.Format("The shared data ({0} words) does not fit before the application at word 0x{1:X}", lWords, mAppOffsetWords));
         }
-        mSections.Add(Tuple.Create(mDataOffsetWords, lWords));
         return true;
     }
 

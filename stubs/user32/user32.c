@@ -1,5 +1,5 @@
 /* Stand-in for the two Windows user32 calls the programs make to add "About" to a window's
- * system menu: GetSystemMenu and AppendMenu(A/W). Built as libuser32.so beside each exe, which
+ * system menu: GetSystemMenu and AppendMenu(A). Built as libuser32.so beside each exe, which
  * Mono loads for Lib "user32" / "user32.dll". It keeps one menu per window, its items in order;
  * there is no real system menu on X11, so nothing is drawn. */
 #include <stdint.h>
@@ -52,11 +52,6 @@ static int append(intptr_t hMenu, unsigned int uFlags, uintptr_t uIDNewItem)
 }
 
 int AppendMenuA(intptr_t hMenu, unsigned int uFlags, uintptr_t uIDNewItem, const char *lpNewItem)
-{
-    return append(hMenu, uFlags, uIDNewItem);
-}
-
-int AppendMenuW(intptr_t hMenu, unsigned int uFlags, uintptr_t uIDNewItem, const void *lpNewItem)
 {
     return append(hMenu, uFlags, uIDNewItem);
 }

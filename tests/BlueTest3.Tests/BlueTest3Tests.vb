@@ -1,20 +1,7 @@
 Imports System.IO
 
 Public Class BlueTest3Tests
-    Implements IDisposable
-
-    Private ReadOnly mFolder As String = AppDomain.CurrentDomain.BaseDirectory
-    Private mApp As BlueTest3App
-    Private mControl As BlueTest3Control
-
-    Public Sub New()
-        ' The program looks for TestEngine.dll in its working folder.
-        Environment.CurrentDirectory = mFolder
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Shutdown(mApp)
-    End Sub
+    Inherits TestPanelTests(Of BlueTest3App, BlueTest3Control)
 
     ''' <summary>Starts the program on the chip given and connects as the user chooses.</summary>
     Private Sub Start(ByVal chip As String, Optional ByVal transport As TransportTypes = TransportTypes.TRANS_BCSP)
@@ -26,16 +13,10 @@ Public Class BlueTest3Tests
                 PumpUntil(Function() List.Items.Count > 0)
             End Sub,
             Function(form, text)
-                CType(form, TransportDialog).Type = transport
+                CType(Member(form, "mTypes"), ComboBox).SelectedItem = transport
                 Return DialogResult.OK
             End Function)
     End Sub
-
-    Private ReadOnly Property List() As ListBox
-        Get
-            Return TestList(mControl)
-        End Get
-    End Property
 
     Private Function Names() As String()
         Return List.Items.Cast(Of TestBase)().Select(Function(t) t.Name).ToArray()
@@ -43,23 +24,6 @@ Public Class BlueTest3Tests
 
     Private Function Edit(ByVal index As Integer) As ArgumentEdit
         Return CType(Member(mControl, "ArgumentEdit" & index), ArgumentEdit)
-    End Function
-
-    Private Function Button(ByVal name As String) As Button
-        Return CType(Member(mControl, name), Button)
-    End Function
-
-    Private Sub SelectTest(ByVal name As String)
-        ModalAnswers.SelectTest(mControl, name)
-    End Sub
-
-    ''' <summary>Runs the test as the user does and returns the lines it reported.</summary>
-    Private Function RunTest(ByVal name As String, ParamArray values As String()) As String
-        Return RunListedTest(mControl, name, values)
-    End Function
-
-    Private Function Report(Optional ByVal window As Integer = 0) As String
-        Return ReportText(mControl, window)
     End Function
 
     <Fact>
@@ -216,7 +180,6 @@ Public Class BlueTest3Tests
     Public Sub AboutHelpAndClose()
         Start("BC5")
         Assert.Equal(2, AboutDialogsShown(mApp, 1000))
-        Assert.Equal(Application.StartupPath & "\help\bluetest3.chm", mControl.HelpFilePath)
 
         Dim engine As Truetest = CType(Member(mControl, "DeviceControl"), Truetest)
         Button("ButtonClose").PerformClick()

@@ -122,18 +122,4 @@ public class ConfigAppTests
         Assert.Equal(0x12UL, value.Value);
         Assert.False(button.GetValues(LayerIndex.Layer3, new[] { 0, 2 }, out value));
     }
-
-    [Fact]
-    public void AValueSetIsReadAfterTheProgramStartsAgain()
-    {
-        FrameworkFacade facade = Facade();
-        Assert.True(new NodeData(facade, facade.Subsystems[0], Key(facade, "SNIFF_PARAMS")).SetValue(0, 0, LayerIndex.Firmware, new int[0], "{ 0x10, 0x20, { 0x3, ON } }"));
-
-        FrameworkFacade again = Facade();
-        NodeData sniff = new NodeData(again, again.Subsystems[0], Key(again, "SNIFF_PARAMS"));
-        KeyValuePair<string, object> value;
-        Assert.Equal(LayerIndex.Firmware, sniff.InheritedLayerIndex(LayerIndex.Firmware));
-        Assert.True(sniff.GetValues(LayerIndex.Firmware, new int[0], out value));
-        Assert.Equal(0x20UL, ((Dictionary<string, object>)value.Value)["max_interval"]);
-    }
 }

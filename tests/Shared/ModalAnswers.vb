@@ -96,35 +96,6 @@ Public Module ModalAnswers
         End While
     End Sub
 
-    ''' <summary>The test list of a test panel.</summary>
-    Public Function TestList(ByVal panel As Control) As ListBox
-        Return CType(Member(panel, "ListTests"), ListBox)
-    End Function
-
-    Public Sub SelectTest(ByVal panel As Control, ByVal name As String)
-        TestList(panel).SelectedItem = TestList(panel).Items.Cast(Of TELDEDOR.HostTools.Common.TestControl.TestBase)().First(Function(t) t.Name = name)
-    End Sub
-
-    ''' <summary>The text of a test panel's report window, without carriage returns.</summary>
-    Public Function ReportText(ByVal panel As Control, Optional ByVal window As Integer = 0) As String
-        Return CType(Member(panel, "mReportWindows"), TextBox())(window).Text.Replace(vbCr, "")
-    End Function
-
-    ''' <summary>
-    ''' Runs a listed test as the user does, with the values typed into its edits in order, and
-    ''' returns the messages it showed and the lines it reported in both windows.
-    ''' </summary>
-    Public Function RunListedTest(ByVal panel As Control, ByVal name As String, ParamArray values As String()) As String
-        SelectTest(panel, name)
-        For i As Integer = 0 To values.Length - 1
-            ' Typed into the edit's text box, or chosen in its list, whichever it shows.
-            CType(Member(panel, "ArgumentEdit" & i), Control).Controls.Cast(Of Control)().Last(Function(c) c.Visible).Text = values(i)
-        Next
-        Dim before As Integer = ReportText(panel, 0).Length, beforeResults As Integer = ReportText(panel, 1).Length
-        Dim messages As List(Of String) = Run(Sub() CallMember(TestList(panel), "OnDoubleClick", EventArgs.Empty), Function(form, text) DialogResult.OK)
-        Return String.Join(vbLf, messages) & ReportText(panel, 0).Substring(before) & ReportText(panel, 1).Substring(beforeResults)
-    End Function
-
     ''' <summary>Lets the message loop run for ms milliseconds.</summary>
     Public Sub Pump(ByVal ms As Integer)
         Dim until As Date = Date.Now.AddMilliseconds(ms)
@@ -168,3 +139,59 @@ Public Module ModalAnswers
         Throw New MissingMemberException(name)
     End Function
 End Module
+
+''' <summary>
+''' The tests of a program whose window holds a test panel: each starts the program from the
+''' folder that holds it and its engine, drives the panel as the user does, and shuts it down.
+''' </summary>
+Public MustInherit Class TestPanelTests(Of TApp As Form, TPanel As Control)
+    Implements IDisposable
+
+    Protected ReadOnly mFolder As String = AppDomain.CurrentDomain.BaseDirectory
+    Protected mApp As TApp
+    Protected mControl As TPanel
+
+    Protected Sub New()
+        ' The program looks for its engine in its working folder.
+        Environment.CurrentDirectory = mFolder
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Shutdown(mApp)
+    End Sub
+
+    ''' <summary>The panel's test list.</summary>
+    Protected ReadOnly Property List() As ListBox
+        Get
+            Return CType(Member(mControl, "ListTests"), ListBox)
+        End Get
+    End Property
+
+    Protected Function Button(ByVal name As String) As Button
+        Return CType(Member(mControl, name), Button)
+    End Function
+
+    Protected Sub SelectTest(ByVal name As String)
+        List.SelectedItem = List.Items.Cast(Of TELDEDOR.HostTools.Common.TestControl.TestBase)().First(Function(t) t.Name = name)
+    End Sub
+
+    ''' <summary>The text of the panel's report window, without carriage returns.</summary>
+    Protected Function Report(Optional ByVal window As Integer = 0) As String
+        Return CType(Member(mControl, "mReportWindows"), TextBox())(window).Text.Replace(vbCr, "")
+    End Function
+
+    ''' <summary>
+    ''' Runs a listed test as the user does, with the values typed into its edits in order, and
+    ''' returns the messages it showed and the lines it reported in both windows.
+    ''' </summary>
+    Protected Function RunTest(ByVal name As String, ParamArray values As String()) As String
+        SelectTest(name)
+        For i As Integer = 0 To values.Length - 1
+            ' Typed into the edit's text box, or chosen in its list, whichever it shows.
+            CType(Member(mControl, "ArgumentEdit" & i), Control).Controls.Cast(Of Control)().Last(Function(c) c.Visible).Text = values(i)
+        Next
+        Dim before As Integer = Report(0).Length, beforeResults As Integer = Report(1).Length
+        Dim messages As List(Of String) = Run(Sub() CallMember(List, "OnDoubleClick", EventArgs.Empty), Function(form, text) DialogResult.OK)
+        Return String.Join(vbLf, messages) & Report(0).Substring(before) & Report(1).Substring(beforeResults)
+    End Function
+End Class

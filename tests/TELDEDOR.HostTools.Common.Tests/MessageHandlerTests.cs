@@ -35,12 +35,10 @@ public class MessageHandlerTests
         CUnmanagedMessageHandler native = new CUnmanagedMessageHandler();
         native.set(handler);
 
-        NativeBuffer source = default(NativeBuffer), copy = default(NativeBuffer);
-        *(IntPtr*)&source = Marshal.StringToHGlobalUni("chip reset");
-        Module1.AssignString(&copy, &source);
-        Module1.DestroyString(&source);
-        native.OnStatus(StatusLevels.Error, &copy);
-        Module1.DestroyString(&copy);
+        NativeBuffer message = default(NativeBuffer);
+        *(IntPtr*)&message = Marshal.StringToHGlobalUni("chip reset");
+        native.OnStatus(StatusLevels.Error, &message);
+        Marshal.FreeHGlobal(*(IntPtr*)&message);
 
         Assert.Equal("Error:chip reset", received);
         native.Dispose();

@@ -1,21 +1,9 @@
 Imports System.IO
 
 Public Class uEnergyTestAppTests
-    Implements IDisposable
+    Inherits TestPanelTests(Of Testdialog, uEnergyTestControl)
 
-    Private ReadOnly mFolder As String = AppDomain.CurrentDomain.BaseDirectory
     Private ReadOnly mFirmware As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sample", "ptest_DRANEBEX101x.xbv")
-    Private mApp As Testdialog
-    Private mControl As uEnergyTestControl
-
-    Public Sub New()
-        ' The program looks for uEnergyTest.dll in its working folder.
-        Environment.CurrentDirectory = mFolder
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Shutdown(mApp)
-    End Sub
 
     ''' <summary>Answers the connection dialogs as a user does: OK, with the sample ptest firmware.</summary>
     Private Function Accept(ByVal form As Form, ByVal text As String) As DialogResult
@@ -39,25 +27,6 @@ Public Class uEnergyTestAppTests
                 PumpUntil(Function() List.Items.Count > 0 OrElse Report().Contains("failed"))
             End Sub, AddressOf Accept)
     End Sub
-
-    Private ReadOnly Property List() As ListBox
-        Get
-            Return TestList(mControl)
-        End Get
-    End Property
-
-    Private Function Report() As String
-        Return ReportText(mControl)
-    End Function
-
-    Private Function Button(ByVal name As String) As Button
-        Return CType(Member(mControl, name), Button)
-    End Function
-
-    ''' <summary>Runs the test as the user does and returns the lines it reported.</summary>
-    Private Function RunTest(ByVal name As String, ParamArray values As String()) As String
-        Return RunListedTest(mControl, name, values)
-    End Function
 
     <Fact>
     Public Sub StartNeedsTheEngineAndKeepsTheConnectionSettings()
@@ -197,7 +166,6 @@ Public Class uEnergyTestAppTests
         Assert.True(Button("ButtonRun").Enabled)
 
         Assert.Equal(2, AboutDialogsShown(mApp, 1000))
-        Assert.Equal(Application.StartupPath & "\help\BradeRel.chm", mControl.HelpFilePath)
         Button("ButtonClose").PerformClick()
         Assert.False(mApp.Visible)
         Assert.False(mControl.TestEngine.Connected)

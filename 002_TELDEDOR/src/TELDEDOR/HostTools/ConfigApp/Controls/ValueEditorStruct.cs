@@ -15,7 +15,7 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
     public class ValueEditorStruct : ValueEditorBase
     {
         /// <summary>The structure editors of their own, found once.</summary>
-        private static readonly Type[] sStructEditorTypes = typeof(StructEditorBase).Assembly.GetTypes()
+        private static readonly Type[] mStructEditorTypes = typeof(StructEditorBase).Assembly.GetTypes()
             .Where(t => t.IsSubclassOf(typeof(StructEditorBase)) && !t.IsAbstract).ToArray();
 
         private readonly List<KeyValuePair<string[], ElementEditorBase>> mElements = new List<KeyValuePair<string[], ElementEditorBase>>();
@@ -46,7 +46,7 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
 
         protected override void ParseMetadata()
         {
-            foreach (Type lType in sStructEditorTypes)
+            foreach (Type lType in mStructEditorTypes)
             {
                 StructEditorBase lEditor = (StructEditorBase)Activator.CreateInstance(lType);
                 if (mStructEditor == null && string.Equals(lEditor.EditorFor, mMetadata.Format, StringComparison.OrdinalIgnoreCase))

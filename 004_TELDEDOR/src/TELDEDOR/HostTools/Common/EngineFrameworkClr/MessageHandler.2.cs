@@ -719,9 +719,9 @@ namespace TELDEDOR.HostTools.Common.EngineFrameworkClr
                 GCHandle.FromIntPtr((IntPtr)mEngineObserver).Free();
                 mEngineObserver = null;
             }
-            lock (sLiveHandlers)
+            lock (mLiveHandlers)
             {
-                sLiveHandlers.Remove(this);
+                mLiveHandlers.Remove(this);
             }
         }
     }

@@ -13,9 +13,9 @@ namespace TELDEDOR.HostTools.Common.EngineFrameworkClr
 		/// The handlers made and not yet disposed; the static Debug* and Status* methods reach
 		/// the events of each of them.
 		/// </summary>
-		private static readonly List<MessageHandler> sLiveHandlers = new List<MessageHandler>();
+		private static readonly List<MessageHandler> mLiveHandlers = new List<MessageHandler>();
 
-		private static string sErrorMsg;
+		private static string mErrorMsg;
 
 		/// <summary>
 		/// Makes the native handler that the engine calls back, set to this instance, and the
@@ -27,26 +27,26 @@ namespace TELDEDOR.HostTools.Common.EngineFrameworkClr
 			lUnmanaged.set(this);
 			mUnmanaged = (CUnmanagedMessageHandler*)GCHandle.ToIntPtr(GCHandle.Alloc(lUnmanaged));
 			mEngineObserver = (CUnmanagedEngineObserver*)GCHandle.ToIntPtr(GCHandle.Alloc(new CUnmanagedEngineObserver(lUnmanaged)));
-			lock (sLiveHandlers)
+			lock (mLiveHandlers)
 			{
-				sLiveHandlers.Add(this);
+				mLiveHandlers.Add(this);
 			}
 		}
 
 		/// <summary>The text of the last SetErrorMsg, or null.</summary>
-		public static string ErrorMsg { get { return sErrorMsg; } }
+		public static string ErrorMsg { get { return mErrorMsg; } }
 
 		/// <summary>Records an error for the framework's last-error report.</summary>
 		public static void SetErrorMsg(int code, string message)
 		{
-			sErrorMsg = message;
+			mErrorMsg = message;
 		}
 
 		private static MessageHandler[] LiveHandlers()
 		{
-			lock (sLiveHandlers)
+			lock (mLiveHandlers)
 			{
-				return sLiveHandlers.ToArray();
+				return mLiveHandlers.ToArray();
 			}
 		}
 

@@ -59,11 +59,5 @@ namespace TELDEDOR.HostTools.Common.TestControl
                 Visible = value != null;
             }
         }
-
-        public override string Text
-        {
-            get { return mEdit.Text; }
-            set { mEdit.Text = value; }
-        }
     }
 }
