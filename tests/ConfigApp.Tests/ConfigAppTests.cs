@@ -49,6 +49,7 @@ public class ConfigAppTests
             { "BD_ADDR = 00:02:5B:00:EB:01", "00:02:5B:00:EB:01" },
             { "PAIRING_KEY = [ 01 02 0A ]", "[ 01 02 0A ]" },
             { "CHANNEL_MAP = { 0xFFFF, 0xFF }", "{ 0xFFFF, 0x00FF }" },
+            { "CHANNEL_MAP = { }", "{ }" },
             { "SNIFF_PARAMS = { 0x10, 0x20, { 0x3, ON } }", "{ 0x0010, 0x0020, { 0x3, ON } }" },
             { "TX_POWER_TABLE = { { { 1, 2 }, { 3, 4, 1, 5, 6, 0 }, -10 } }", "{ { { 0x01, 0x02 }, { 0x03, 0x04, 0x01, 0x05, 0x06, 0x00 }, -10 } }" },
             { "3 = 0x20", "32" },
@@ -72,6 +73,8 @@ public class ConfigAppTests
         Assert.Equal("{ 0x____, 0x____, { 0x_, _ } }", Flat(sniff.Serialize(sniff.Empty, HtfText.CommentStyles.None)));
         HtfText count = new HtfText(Key(facade, "MAX_CONNECTIONS"));
         Assert.Equal("_ /* 1..7 */", Flat(count.Serialize(count.Empty, HtfText.CommentStyles.ValueRange)));
+        HtfText name = new HtfText(Key(facade, "DEVICE_NAME"));
+        Assert.Equal("\"\"", Flat(name.Serialize(name.Empty, HtfText.CommentStyles.None)));
     }
 
     [Fact]

@@ -233,6 +233,7 @@ public class MainWindowTests : IDisposable
             new[] { "SNIFF_PARAMS", "{ 0x0320, 0x0640 }", "SNIFF_PARAMS: \"{ 0x0320, 0x0640 }\" is not a valid value" },
             new[] { "PAIRING_KEY", "01 23", "PAIRING_KEY: \"01 23\" is not a valid value" },
             new[] { "MAX_CONNECTIONS", "99", "MAX_CONNECTIONS: 99 is outside 1 .. 7" },
+            new[] { "CHANNEL_MAP", "{ }", "CHANNEL_MAP: Length 0 is outside 1 .. 5" },
         };
         foreach (string[] key in refused)
         {
@@ -311,6 +312,20 @@ public class MainWindowTests : IDisposable
     }
 
     [Fact]
+    public void AnArrayShowsAndSetsOnlyTheElementsOfTheLayerChosen()
+    {
+        Preset("CHANNEL_MAP", LayerIndex.Layer2, "{ 0x1, 0x2, 0x3 }");
+        Preset("CHANNEL_MAP", LayerIndex.Layer3, "{ 0x4 }");
+        Start();
+        Choose("CHANNEL_MAP");
+        Assert.Equal(3, ValueEditors.Count);
+        Layer("Layer3");
+        Assert.Equal(new[] { "0x4" }, ValueEditors.Select(e => e.EditControl.Text));
+        Assert.Empty(Click("buttonSet"));
+        Assert.Equal("CHANNEL_MAP = { 0x0004 }", Stored("CHANNEL_MAP", LayerIndex.Layer3));
+    }
+
+    [Fact]
     public void TheIndexEditorsChooseTheValueShown()
     {
         Preset("BUTTON_EVENT", LayerIndex.Layer2, "0x5", 0, 0);
@@ -383,6 +398,15 @@ public class MainWindowTests : IDisposable
             Menu("Sort", "Sort by " + column).PerformClick();
             Assert.Equal(texts.OrderByDescending(t => t, order), KeyNodes.Select(n => n.Cells[(int)column].Text));
         }
+        Node keys = new Node("keys");
+        foreach (string name in new[] { "B", "A", "C" })
+        {
+            Node key = new Node(name);
+            key.Cells.Add(new Cell(name == "C" ? "y" : "x"));
+            keys.Nodes.Add(key);
+        }
+        keys.Nodes.Sort(new Level1NodeComparer2Reverse(1, 0));
+        Assert.Equal("C B A", string.Join(" ", keys.Nodes.Cast<Node>().Select(n => n.Text)));
     }
 
     [Fact]
@@ -423,6 +447,9 @@ public class MainWindowTests : IDisposable
             Assert.False(viewer.Visible);
             Assert.False(Field<System.Threading.Thread>(viewer, "logWatcher").IsAlive);
             mWindow.Close();
+            Log4NetSimpleViewer unshown = new Log4NetSimpleViewer();
+            unshown.Dispose();
+            Assert.True(Field<System.Threading.Thread>(unshown, "logWatcher").Join(2000));
         }
     }
 

@@ -82,12 +82,11 @@ namespace DevComponents.AdvTree
 			}
 			else
 			{
-				// The arguments are swapped, so only the first column sorts in reverse.
+				// The arguments are swapped, so both columns sort in reverse.
 				retval=String.Compare(n2.Cells[mColumnIndex1st].Text,n1.Cells[mColumnIndex1st].Text);
 				if(retval==0 && mColumnIndex1st!=mColumnIndex2nd)
 				{
-					// Ties on the first column are still ordered ascending by the second column.
-					retval=String.Compare(n1.Cells[mColumnIndex2nd].Text,n2.Cells[mColumnIndex2nd].Text);
+					retval=String.Compare(n2.Cells[mColumnIndex2nd].Text,n1.Cells[mColumnIndex2nd].Text);
 				}
 			}
 			return retval;

@@ -231,13 +231,18 @@ namespace TELDEDOR.HostTools.ConfigApp
         }
 
         /// <summary>
-        /// Why a parsed value breaks its key's range: a number, or an array element's or a
-        /// structure field's number, outside its Min..Max; null where none is.
+        /// Why a parsed value breaks its key's range: an array's length outside its
+        /// ArrayMinLength..ArrayMaxLength, or a number, or an array element's or a structure
+        /// field's number, outside its Min..Max; null where none is.
         /// </summary>
         private static string RangeError(Metadata metadata, object value)
         {
             object[] lElements = value as object[];
             Dictionary<string, object> lFields = value as Dictionary<string, object>;
+            if (lElements != null && (lElements.Length < metadata.ArrayMinLength || lElements.Length > metadata.ArrayMaxLength))
+            {
+                return string.Format(CultureInfo.InvariantCulture, "Length {0} is outside {1} .. {2}", lElements.Length, metadata.ArrayMinLength, metadata.ArrayMaxLength);
+            }
             if (lElements != null)
             {
                 return lElements.Select(e => RangeError(metadata, ((KeyValuePair<string, object>)e).Value)).FirstOrDefault(e => e != null);

@@ -801,9 +801,12 @@ namespace TELDEDOR.HostTools.ConfigApp
                 {
                     MessageHandler.DebugEntry();
 
-                    // The empty value is a zero-length byte array rather than null, so Serialize
-                    // writes "[  ]" or MAC blanks instead of the null placeholder.
-                    KeyValuePair<string, object> emptyValue = new KeyValuePair<string, object>(mMetadata.Name, new byte[0]);
+                    // The empty value is an empty string for a unicode string, else a zero-length
+                    // byte array rather than null, so Serialize writes "", "[  ]" or MAC blanks
+                    // instead of the null placeholder.
+                    object empty = (string.Compare(mMetadata.Format, "unicode_string", StringComparison.OrdinalIgnoreCase) == 0)
+                        ? (object)string.Empty : new byte[0];
+                    KeyValuePair<string, object> emptyValue = new KeyValuePair<string, object>(mMetadata.Name, empty);
 
                     MessageHandler.DebugExit(emptyValue);
 
@@ -1119,12 +1122,12 @@ namespace TELDEDOR.HostTools.ConfigApp
                 bool bRetVal = false;
 
                 // Unlike UIntElement there is no uppercasing here, so "0x" and "u" are matched
-                // without regard to case by these comparisons. The text is passed on as written.
+                // without regard to case, and the suffix is trimmed in either case.
                 if (text.EndsWith("U", StringComparison.OrdinalIgnoreCase))
                 {
                     MessageHandler.DebugBasicFormat(CultureInfo.InvariantCulture, "Unsigned number ({0}) passed to Int", text);
 
-                    text = text.TrimEnd(new char[] { 'U' });
+                    text = text.TrimEnd(new char[] { 'U', 'u' });
                 }
 
                 if (text.StartsWith("0X", StringComparison.OrdinalIgnoreCase))
@@ -1133,7 +1136,7 @@ namespace TELDEDOR.HostTools.ConfigApp
 
                     // The hex digits are read as an unsigned bit pattern. A value above the signed
                     // maximum for the width is then reinterpreted as negative. For example, "0xFF"
-                    // at width 8 gives 255, which is cast through sbyte to -1.
+                    // at width 8 gives 255, whose sign bit is extended to -1.
                     bRetVal = long.TryParse(text.Substring(2), NumberStyles.HexNumber, CultureInfo.InvariantCulture, out temp);
 
                     if (bRetVal)
@@ -1142,22 +1145,8 @@ namespace TELDEDOR.HostTools.ConfigApp
 
                         if (temp > absoluteLimit)
                         {
-                            // Only widths of 8, 16 and 32 are narrowed here. Other widths keep the
-                            // positive value.
-                            switch (mBitWidth/8)
-                            {
-                                case 1:
-                                    temp = (sbyte)temp;
-                                    break;
-
-                                case 2:
-                                    temp = (Int16)temp;
-                                    break;
-
-                                case 4:
-                                    temp = (Int32)temp;
-                                    break;
-                            }
+                            // The field's top bit is its sign bit, whatever the width.
+                            temp = (temp << HtfText.BiggestFieldWidthAllowed - mBitWidth) >> HtfText.BiggestFieldWidthAllowed - mBitWidth;
                         }
                     }
                 }
@@ -1710,7 +1699,8 @@ namespace TELDEDOR.HostTools.ConfigApp
                 {
                     List<object> objList = new List<object>();
 
-                    bool bDone = false;
+                    // Braces with nothing between them are an empty array, with no element to parse.
+                    bool bDone = (text.Trim().Length == 0);
 
                     while (!bDone)
                     {

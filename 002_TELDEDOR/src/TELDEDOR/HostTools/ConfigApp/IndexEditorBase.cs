@@ -59,10 +59,8 @@ namespace TELDEDOR.HostTools.ConfigApp
 
                     this.SetToolTip();
 
-                    if (!String.IsNullOrEmpty(this.ValidationErrors))
-                    {
-                        this.SetError(this.EditControl, this.ValidationErrors);
-                    }
+                    // Empty errors clear the icon that an earlier table index left.
+                    this.SetError(this.EditControl, this.ValidationErrors);
 
                     this.LabelIndexName.Text = this.mTableIndex.Name;
                 }

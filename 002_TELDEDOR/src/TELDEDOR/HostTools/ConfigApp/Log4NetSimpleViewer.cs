@@ -26,7 +26,7 @@ namespace TELDEDOR.HostTools.ConfigApp
             //
             this.InitializeComponent();
             // A new Thread is a foreground thread by default, so this loop keeps the process alive
-            // until mWatchingLog is cleared.
+            // until mWatchingLog is cleared, on closing or at Dispose.
             this.logWatcher = new System.Threading.Thread(LogWatcher);
             this.logWatcher.Start();
         }
@@ -93,6 +93,8 @@ namespace TELDEDOR.HostTools.ConfigApp
         {
             if( disposing )
             {
+                // A viewer that was never closed still has its watcher running.
+                this.mWatchingLog = false;
                 if(components != null)
                 {
                     components.Dispose();

@@ -77,9 +77,16 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                 this.labelOid.Text = string.Empty;
                 this.textBoxDescription.Clear();
 
-                splitContainerEditor.Panel1.Controls.Clear();
+                // Disposing an editor also takes it out of its panel.
+                while (splitContainerEditor.Panel1.Controls.Count > 0)
+                {
+                    splitContainerEditor.Panel1.Controls[0].Dispose();
+                }
                 panelValueEditor.SuspendLayout();
-                panelValueEditor.Controls.Clear();
+                while (panelValueEditor.Controls.Count > 0)
+                {
+                    panelValueEditor.Controls[0].Dispose();
+                }
                 panelValueEditor.ResumeLayout();
 
                 // The old editors were just removed, so no selection may survive into the new key.
@@ -444,9 +451,9 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                 }
                 else
                 {
-                    // Editors are added until they match the stored array length but are never
-                    // removed here. Extra editors keep their own value, or get an empty one if
-                    // they have none.
+                    // Editors are added or removed until they match the stored array length, so
+                    // no element of another index or layer is left to be set. One editor always
+                    // stays, and gets an empty value when no element is stored.
                     if (mNodeData.Metadata.IsArray)
                     {
                         object[] values2 = (object[]) values.Value;
@@ -473,6 +480,18 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                             ve.Refresh();
                         }
 
+                        while (panelValueEditor.Controls.Count > Math.Max(1, values2.Length))
+                        {
+                            Control extra = panelValueEditor.Controls[values2.Length];
+
+                            if (extra == mActiveValueEditor)
+                            {
+                                mActiveValueEditor = null;
+                            }
+
+                            extra.Dispose();
+                        }
+
                         for (int ii = values2.Length; 
                              ii < panelValueEditor.Controls.Count; 
                              ii++)
@@ -480,10 +499,7 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                             ValueEditorBase ve =
                                 panelValueEditor.Controls[ii] as ValueEditorBase;
 
-                            if (ve.Value.Value == null)
-                            {
-                                ve.Value = this.MakeEmptyValue(mNodeData.Metadata);
-                            }
+                            ve.Value = this.MakeEmptyValue(mNodeData.Metadata);
 
                             ve.Refresh();
                         }
@@ -1150,16 +1166,28 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                 Cursor cursor = this.Cursor;
                 this.Cursor = Cursors.WaitCursor;
 
-                panelValueEditor.Controls.Clear();
-                mActiveValueEditor = null;
+                // The editors stay, with their values, when the framework refuses the delete.
+                if (this.SaveValues(string.Empty))
+                {
+                    while (panelValueEditor.Controls.Count > 0)
+                    {
+                        panelValueEditor.Controls[0].Dispose();
+                    }
+                    mActiveValueEditor = null;
 
-                this.SaveValues(string.Empty);
-                // Set is disabled before ShowEditor so the now empty layer shows the "No values
-                // defined" prompt instead of empty panels.
-                this.buttonSet.Enabled = false;
+                    // Set is disabled before ShowEditor so the now empty layer shows the "No
+                    // values defined" prompt instead of empty panels.
+                    this.buttonSet.Enabled = false;
 
-                this.ShowEditor();
-                this.SetButtonEnables();
+                    this.ShowEditor();
+                    this.SetButtonEnables();
+                }
+                else
+                {
+                    NodeData.ShowLastFrameworkError(
+                        System.Reflection.MethodBase.GetCurrentMethod().Name,
+                        "Could not DELETE value(s)");
+                }
 
                 this.Cursor = cursor;
             }
@@ -1195,6 +1223,7 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                         panelValueEditor.Controls.GetChildIndex(mActiveValueEditor);
 
                     panelValueEditor.Controls.Remove(mActiveValueEditor);
+                    mActiveValueEditor.Dispose();
                     mActiveValueEditor = null;
 
                     // This is reached only when ArrayMinLength is zero or less. Removing the last
