@@ -20,6 +20,7 @@ public class MessageHandlerTests
         MessageHandler.DebugExit(42);
         MessageHandler.StatusWarning("low battery");
         handler.Dispose();
+        handler.Dispose();
         MessageHandler.StatusError("after dispose");
 
         Assert.Equal(new[] { "Basic:Store 7", "EntryExit:<- 42" }, debug);
@@ -33,10 +34,12 @@ public class MessageHandlerTests
         string received = null;
         handler.Status += (s, e) => received = e.Level + ":" + e.Message;
         CUnmanagedMessageHandler native = new CUnmanagedMessageHandler();
-        native.set(handler);
 
         NativeBuffer message = default(NativeBuffer);
         *(IntPtr*)&message = Marshal.StringToHGlobalUni("chip reset");
+        native.OnStatus(StatusLevels.Error, &message);
+        Assert.Null(received);
+        native.set(handler);
         native.OnStatus(StatusLevels.Error, &message);
         Marshal.FreeHGlobal(*(IntPtr*)&message);
 

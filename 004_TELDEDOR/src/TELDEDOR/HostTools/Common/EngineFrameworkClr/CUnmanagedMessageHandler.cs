@@ -10,8 +10,8 @@ namespace TELDEDOR.HostTools.Common.EngineFrameworkClr
 
 		public CUnmanagedMessageHandler()
 		{
-			// The handle starts empty, so callbacks that arrive before set() reach a null
-			// listener.
+			// The handle starts empty, so callbacks that arrive before set() reach no listener
+			// and are ignored.
 			mInstance = GCHandle.ToIntPtr(GCHandle.Alloc(null));
 		}
 
@@ -32,17 +32,17 @@ namespace TELDEDOR.HostTools.Common.EngineFrameworkClr
 
 		public override void OnProgress(short progress)
 		{
-			MonoMessageHandler.get(this).OnProgress(progress);
+			MonoMessageHandler.get(this)?.OnProgress(progress);
 		}
 
 		public override void OnStatus(StatusLevels level, NativeBuffer* response)
 		{
-			MonoMessageHandler.get(this).OnStatus(level, response);
+			MonoMessageHandler.get(this)?.OnStatus(level, response);
 		}
 
 		public override void OnDebug(DebugLevels level, NativeBuffer* response)
 		{
-			MonoMessageHandler.get(this).OnDebug(level, response);
+			MonoMessageHandler.get(this)?.OnDebug(level, response);
 		}
 	}
 

@@ -694,8 +694,7 @@ namespace TELDEDOR.HostTools.Common.EngineFrameworkClr
     // -------------
         private unsafe CUnmanagedEngineObserver* mEngineObserver = null;
         /// <summary>
-        /// This pointer is not reset to null after it is freed. A second Dispose would pass the
-        /// same pointer to FreeMessageHandler again.
+        /// This pointer is reset to null once it is freed, so a second Dispose frees nothing.
         /// </summary>
         private unsafe CUnmanagedMessageHandler* mUnmanaged = null;
         
@@ -709,6 +708,7 @@ namespace TELDEDOR.HostTools.Common.EngineFrameworkClr
                 // The 1u flag is passed unchanged to the native free routine, and its result is
                 // stored but never used.
                 lResult = Module1.FreeMessageHandler(lUnmanaged, 1u);
+                mUnmanaged = null;
             }
             else
             {
