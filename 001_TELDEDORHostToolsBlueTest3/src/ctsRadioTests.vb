@@ -154,8 +154,10 @@ Public MustInherit Class BERTest
                 Dim BER As Double
 
                 ' Percentage of received bits that were in error: 25 errored bits out of 10000
-                ' received gives 0.25.
-                BER = dataArrayUI(1) * 100 / dataArrayUI(0)
+                ' received gives 0.25. With no bits received yet it is 0.
+                If dataArrayUI(0) <> 0 Then
+                    BER = dataArrayUI(1) * 100 / dataArrayUI(0)
+                End If
                 ' BERCount is zero on the first table row and again after every 14th, so
                 ' window 1 is cleared and the header rewritten each time, keeping at most 14
                 ' data rows under one header.

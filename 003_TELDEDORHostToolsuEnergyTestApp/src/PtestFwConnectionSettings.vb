@@ -204,6 +204,7 @@ Public Class PTestFwConnectionSettings
             Try
                 fs = File.OpenText(Application.StartupPath & "\" & INSTALL_VERSION_FILE_NAME)
                 verString = fs.ReadLine()
+                fs.Close()
                 Dim rxVerNum As Regex = New Regex("^(\d+\.\d+\.\d+)\.\d+$")
                 If verString IsNot Nothing AndAlso rxVerNum.IsMatch(verString) Then
                     mPtestSettingsRegKeyPath = PTEST_SETTINGS_REG_KEY_PATH & "\" _
@@ -443,7 +444,7 @@ Public Class PTestFwConnectionSettings
 
         If mOtauAppCsOption = OtauAppCsOption_t.APP_OFFSET Then
             'Validate hex string entered into OTAU App Offset (bytes) text box
-            If Not UInt32.TryParse(TextBoxOtauAppOffset.Text, NumberStyles.HexNumber, CultureInfo.CurrentCulture, offsetBytes) Then
+            If Not UInt32.TryParse(TextBoxOtauAppOffset.Text, NumberStyles.HexNumber, CultureInfo.CurrentCulture, offsetBytes) OrElse offsetBytes > 16777215 Then
                 ctrlsValid = False
                 MsgBox(String.Format("Invalid value for OTAU application offset. Must be hexadecimal, max value 0x{0:X}.", 16777215), MsgBoxStyle.Critical)
                 TextBoxOtauAppOffset.Focus()

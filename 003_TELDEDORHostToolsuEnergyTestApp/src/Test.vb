@@ -508,6 +508,7 @@ Public Class GetPio64Test
         error_no = uEnergyTest.uetPioGet64(TestEngine.ConnHandle, direction, data)
 
         If (error_no = uEnergyTest.UETERR_NO_ERROR) Then
+            mReporter.ReportBits(IReporter.ReportWindows.Tests, "PIO Direction: 0x{0:X16}", direction)
             mReporter.ReportBits(IReporter.ReportWindows.Tests, "PIO Lines: 0x{0:X16}", data)
         End If
 

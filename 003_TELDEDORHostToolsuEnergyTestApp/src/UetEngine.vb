@@ -91,10 +91,13 @@ Public Class UetEngine
     End Function
 
     ''' <summary>
-    ''' This only clears the flag. The native handle and the cached chip name and version stay
-    ''' as they are, while Close releases all of them.
+    ''' This releases the native handle and clears the flag. The cached chip name and version
+    ''' stay as they are, while Close clears them too.
     ''' </summary>
     Public Sub Disconnect() Implements IDeviceControl.Disconnect
+        If mConnected Then
+            CloseConnectionHandle()
+        End If
         mConnected = False
     End Sub
 

@@ -69,9 +69,12 @@ Public MustInherit Class UetTesterInterface
     Private Sub DataReceivedHandler(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles mSerialPort.DataReceived
         ' Once a comms error is flagged, incoming bytes are left unread and no commands run.
         ' mCommsError is only ever set, never cleared, in this class.
+        ' The buffer is locked, as Open drains it on another thread.
         If Not CommsError() Then
-            TesterReadBytes()
-            ProcessCommand()
+            SyncLock mCommandBuffer
+                TesterReadBytes()
+                ProcessCommand()
+            End SyncLock
         End If
     End Sub
     Protected MustOverride Sub ProcessCommand()
@@ -84,19 +87,22 @@ Public MustInherit Class UetTesterInterface
     End Sub
 
     Public Sub Open(ByVal aPort As String, ByVal aBaudRate As UInt32)
+        ' An open port's name can't be changed, so a reopen closes it first.
+        Me.Close()
         mSerialPort.PortName = aPort
         mSerialPort.BaudRate = CInt(aBaudRate)
         mSerialPort.Handshake = Handshake.None
         mSerialPort.Parity = Parity.None
         mSerialPort.StopBits = StopBits.One
         mSerialPort.DataBits = 8
-        Me.Close()
         Try
             mSerialPort.Open()
             ' Bytes already waiting when the port opens are drained and discarded, so they are
             ' not parsed as a command.
-            TesterReadBytes()
-            mCommandBuffer.Clear()
+            SyncLock mCommandBuffer
+                TesterReadBytes()
+                mCommandBuffer.Clear()
+            End SyncLock
             Dim lProto As String
             If Me.GetType() Is GetType(UetTesterInterfaceTwoWire) Then
                 lProto = UetTesterInterface.UartProtocol.TWO_WIRE.ToString
@@ -196,6 +202,13 @@ Public MustInherit Class UetTesterInterface
             Report(String.Format("{0}Error: {1}", ControlChars.Tab, error_str))
         End If
         Return aResult
+    End Function
+
+    ''' <summary>
+    ''' A device result other than 0 and 1, which CheckUetRes logs as successful, is a failure.
+    ''' </summary>
+    Protected Shared Function DutFailed(ByVal aResult As Integer) As Boolean
+        Return aResult <> 0 AndAlso aResult <> 1
     End Function
 
     Private Sub UpdateState(ByVal aTestStatus As TestStatus)

@@ -149,7 +149,7 @@ Public Class UetTesterInterfaceHci
 
         'parse 16 bit command opcode
         'format is 6 bit OGF, 10 bit OCF
-        Dim Ocf As UShort = CUShort(((mCommandBuffer(2) And &H3) << 0) + mCommandBuffer(1))
+        Dim Ocf As UShort = CUShort(((mCommandBuffer(2) And &H3) << 8) + mCommandBuffer(1))
         ' OGF is the top 6 bits of the high opcode byte; a high byte of 0x20 gives OGF 8, the
         ' LE group, and 0x0C gives 3.
         Dim Ogf As Byte = (mCommandBuffer(2) And &HFC) >> 2
@@ -160,8 +160,8 @@ Public Class UetTesterInterfaceHci
         If (Ogf = HCI_CONTROL_OGF) AndAlso (Ocf = HCI_OCF_RESET) Then
 
             'perform the reset
-            If (DutReset() <> 0) Then
-                ' Every nonzero result from the DUT maps to the single unspecified-error
+            If DutFailed(DutReset()) Then
+                ' Every failed result from the DUT maps to the single unspecified-error
                 ' status.
                 status = HCI_CMD_ERROR_UNSPECIFIED
             End If
@@ -176,7 +176,7 @@ Public Class UetTesterInterfaceHci
                 Case HCI_OCF_LERT
 
                     'set up DUT to run in receive tests
-                    If (DutLert(mCommandBuffer(mCommandBuffer.Count - 1)) <> 0) Then
+                    If DutFailed(DutLert(mCommandBuffer(mCommandBuffer.Count - 1))) Then
                         status = HCI_CMD_ERROR_UNSPECIFIED
                     End If
 
@@ -186,9 +186,9 @@ Public Class UetTesterInterfaceHci
                 Case HCI_OCF_LETT
 
                     'perform tx test
-                    If (DutLett(mCommandBuffer(mCommandBuffer.Count - 3), _
+                    If DutFailed(DutLett(mCommandBuffer(mCommandBuffer.Count - 3), _
                                 mCommandBuffer(mCommandBuffer.Count - 2), _
-                                mCommandBuffer(mCommandBuffer.Count - 1)) <> 0) Then
+                                mCommandBuffer(mCommandBuffer.Count - 1))) Then
                         status = HCI_CMD_ERROR_UNSPECIFIED
                     End If
 
@@ -198,7 +198,7 @@ Public Class UetTesterInterfaceHci
                 Case HCI_OCF_LETE
 
                     'perform test end
-                    If (DutLete(receivedPackets) <> 0) Then
+                    If DutFailed(DutLete(receivedPackets)) Then
                         status = HCI_CMD_ERROR_UNSPECIFIED
                     End If
 

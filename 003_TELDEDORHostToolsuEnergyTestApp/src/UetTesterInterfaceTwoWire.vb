@@ -82,13 +82,13 @@ Public Class UetTesterInterfaceTwoWire
 
                 'perform the DUT reset
                 encounteredError = DutReset()
-                SendStatusEvent(encounteredError = 0)
+                SendStatusEvent(Not DutFailed(encounteredError))
 
             Case CMD_LERT
 
                 'enable the DUT in LE receive mode
                 encounteredError = DutLert(mCommandBuffer(0) And &H3F)
-                SendStatusEvent(encounteredError = 0)
+                SendStatusEvent(Not DutFailed(encounteredError))
 
             Case CMD_LETT
 
@@ -96,13 +96,13 @@ Public Class UetTesterInterfaceTwoWire
                 encounteredError = DutLett(mCommandBuffer(0) And &H3F, _
                                            (mCommandBuffer(1) And &HFC) >> 2, _
                                            mCommandBuffer(1) And &H3)
-                SendStatusEvent(encounteredError = 0)
+                SendStatusEvent(Not DutFailed(encounteredError))
 
             Case CMD_LETE
 
                 'stop LE test mode on the DUT
                 encounteredError = DutLete(receivedPackets)
-                If encounteredError = 0 Then
+                If Not DutFailed(encounteredError) Then
                     SendPacketReportEvent(receivedPackets)
                 Else
                     SendStatusEvent(False)

@@ -328,7 +328,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             mToolTip.InitialDelay = 500;
             mToolTip.ReshowDelay = 500;
             mToolTip.ShowAlways = true;
-            mToolTip.SetToolTip (numUpDownStoreId, "Set Content File for User Type Store");
+            mToolTip.SetToolTip (btnContentFile, "Set Content File for User Type Store");
             mToolTip.SetToolTip (txtBoxContentFile, "Set Content File for User Type Store");
             mToolTip.SetToolTip (numUpDownStoreId, "Range: " + 1 + " - " + 32767);
 

@@ -169,6 +169,7 @@ Public Class uEnergyTestAppTests
         Button("ButtonClose").PerformClick()
         Assert.False(mApp.Visible)
         Assert.False(mControl.TestEngine.Connected)
+        Assert.Equal(IntPtr.Zero, mControl.TestEngine.ConnHandle)
     End Sub
 
     ''' <summary>Hands the bytes to the interface as the serial port would, and answers its comms error.</summary>
