@@ -111,7 +111,7 @@ Public Class UetTesterInterfaceTwoWire
         End Select
 
         'have we encountered some sort of unexpected error at DUT stage?
-        If (Not CommsError()) AndAlso (encounteredError <> 0) AndAlso (encounteredError <> 1) Then
+        If (Not CommsError()) AndAlso DutFailed(encounteredError) Then
             DutError()
         End If
 

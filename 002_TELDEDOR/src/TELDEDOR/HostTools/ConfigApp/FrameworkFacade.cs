@@ -239,12 +239,12 @@ namespace TELDEDOR.HostTools.ConfigApp
         {
             object[] lElements = value as object[];
             Dictionary<string, object> lFields = value as Dictionary<string, object>;
-            if (lElements != null && (lElements.Length < metadata.ArrayMinLength || lElements.Length > metadata.ArrayMaxLength))
-            {
-                return string.Format(CultureInfo.InvariantCulture, "Length {0} is outside {1} .. {2}", lElements.Length, metadata.ArrayMinLength, metadata.ArrayMaxLength);
-            }
             if (lElements != null)
             {
+                if (lElements.Length < metadata.ArrayMinLength || lElements.Length > metadata.ArrayMaxLength)
+                {
+                    return string.Format(CultureInfo.InvariantCulture, "Length {0} is outside {1} .. {2}", lElements.Length, metadata.ArrayMinLength, metadata.ArrayMaxLength);
+                }
                 return lElements.Select(e => RangeError(metadata, ((KeyValuePair<string, object>)e).Value)).FirstOrDefault(e => e != null);
             }
             if (lFields != null)

@@ -77,16 +77,9 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                 this.labelOid.Text = string.Empty;
                 this.textBoxDescription.Clear();
 
-                // Disposing an editor also takes it out of its panel.
-                while (splitContainerEditor.Panel1.Controls.Count > 0)
-                {
-                    splitContainerEditor.Panel1.Controls[0].Dispose();
-                }
+                DisposeEditors(splitContainerEditor.Panel1);
                 panelValueEditor.SuspendLayout();
-                while (panelValueEditor.Controls.Count > 0)
-                {
-                    panelValueEditor.Controls[0].Dispose();
-                }
+                DisposeEditors(panelValueEditor);
                 panelValueEditor.ResumeLayout();
 
                 // The old editors were just removed, so no selection may survive into the new key.
@@ -538,6 +531,17 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
             }
 
             MessageHandler.DebugExit();
+        }
+
+        /// <summary>
+        /// Disposes each editor in the panel; disposing an editor also takes it out of the panel.
+        /// </summary>
+        private static void DisposeEditors(Control panel)
+        {
+            while (panel.Controls.Count > 0)
+            {
+                panel.Controls[0].Dispose();
+            }
         }
 
         private void RenumberElements()
@@ -1169,10 +1173,7 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                 // The editors stay, with their values, when the framework refuses the delete.
                 if (this.SaveValues(string.Empty))
                 {
-                    while (panelValueEditor.Controls.Count > 0)
-                    {
-                        panelValueEditor.Controls[0].Dispose();
-                    }
+                    DisposeEditors(panelValueEditor);
                     mActiveValueEditor = null;
 
                     // Set is disabled before ShowEditor so the now empty layer shows the "No
