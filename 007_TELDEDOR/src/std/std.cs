@@ -5,17 +5,17 @@ namespace std
         /// <summary>
         /// Copy-assigns through NativeModule; both pointers must refer to live native objects.
         /// </summary>
-        public static void CopyFrom(NativeCopyable* s, NativeCopyable* t)
+        public static void CopyFrom(NativeCopyable* target, NativeCopyable* source)
         {
-            NativeModule.CopyAssign(s, t);
+            NativeModule.CopyAssign(target, source);
         }
     }
 
     internal unsafe struct NativeMovable
     {
-        public static void MoveFrom(NativeMovable* s, NativeMovable* t)
+        public static void MoveFrom(NativeMovable* target, NativeMovable* source)
         {
-            NativeModule.MoveAssign(s, t);
+            NativeModule.MoveAssign(target, source);
         }
     }
 }

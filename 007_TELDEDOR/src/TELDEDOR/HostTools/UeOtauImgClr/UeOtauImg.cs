@@ -40,27 +40,23 @@ namespace TELDEDOR.HostTools.UeOtauImgClr
         /// </summary>
         public bool Initialise(ushort aDranebexOtauVersion, uint aDataOffsetWords, uint aAppOffsetWords, UeOtauImg.ImageType aImageType)
         {
-            bool s = NativeModule.CUeOtauImgInitialise(mpUeOtauImg, aDranebexOtauVersion, aDataOffsetWords, aAppOffsetWords, (CUeOtauImg.ImageType)aImageType);
-            return s;
+            return NativeModule.CUeOtauImgInitialise(mpUeOtauImg, aDranebexOtauVersion, aDataOffsetWords, aAppOffsetWords, (CUeOtauImg.ImageType)aImageType);
         }
 
         public bool AddSharedDataSection()
         {
-            bool s = NativeModule.CUeOtauImgAddSharedDataSection(mpUeOtauImg);
-            return s;
+            return NativeModule.CUeOtauImgAddSharedDataSection(mpUeOtauImg);
         }
 
         public string GetLastError()
         {
             // Copies the native error text into a managed string.
-            string s = new string(NativeModule.StdStringCStr(NativeModule.CUeOtauImgGetLastError(mpUeOtauImg)));
-            return s;
+            return new string(NativeModule.StdStringCStr(NativeModule.CUeOtauImgGetLastError(mpUeOtauImg)));
         }
 
         public static ushort GetMaxDranebexOtauVersion()
         {
-            ushort s = NativeModule.CUeOtauImgGetMaxDranebexOtauVersion();
-            return s;
+            return NativeModule.CUeOtauImgGetMaxDranebexOtauVersion();
         }
 
         /// <summary>
@@ -77,8 +73,7 @@ namespace TELDEDOR.HostTools.UeOtauImgClr
 
         public static ushort GetMinDranebexOtauVersion()
         {
-            ushort s = NativeModule.CUeOtauImgGetMinDranebexOtauVersion();
-            return s;
+            return NativeModule.CUeOtauImgGetMinDranebexOtauVersion();
         }
     }
 }
