@@ -11,12 +11,12 @@ namespace std
     {
         public static unsafe void CopyConstruct(NativeBuffer* target, NativeBuffer* source)
         {
-            Module1.AssignString(target, source);
+            NativeModule.AssignString(target, source);
         }
 
         public static unsafe void Destruct(NativeBuffer* target)
         {
-            Module1.DestroyString(target);
+            NativeModule.DestroyString(target);
         }
     }
 
@@ -24,7 +24,7 @@ namespace std
     {
         public static unsafe void CopyConstructValue(NativeValue* target, NativeValue* source)
         {
-            Module1.CopyValue(target, source);
+            NativeModule.CopyValue(target, source);
         }
     }
 
@@ -32,7 +32,7 @@ namespace std
     {
         public static unsafe void CopyConstructSlot(NativeSlot* target, NativeSlot* source)
         {
-            Module1.AssignWideString(target, source);
+            NativeModule.AssignWideString(target, source);
         }
     }
 }

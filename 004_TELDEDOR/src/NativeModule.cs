@@ -8,7 +8,7 @@ using TELDEDOR.HostTools.Common.EngineFrameworkClr;
 /// string buffer holds, at its start, a pointer to its NUL-terminated UTF-16 text; a native
 /// message handler pointer is the handle of the CUnmanagedMessageHandler it stands for.
 /// </summary>
-public static unsafe class Module1
+public static unsafe class NativeModule
 {
     public static bool IsNativeReady()
     {
