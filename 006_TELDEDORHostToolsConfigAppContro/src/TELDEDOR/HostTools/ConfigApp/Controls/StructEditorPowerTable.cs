@@ -587,26 +587,26 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
             // Basic.
             //
 
-            Dictionary< string, int > flagNames = new Dictionary< string, int >();
+            Dictionary< string, int > attenuationNames = new Dictionary< string, int >();
             // Both attenuation combos use this one dictionary, so "Less" maps to 0 and "More" maps
             // to 4 for basic and enhanced alike.
-            flagNames.Add( "Less", 0 );
-            flagNames.Add( "More", 4 );
+            attenuationNames.Add( "Less", 0 );
+            attenuationNames.Add( "More", 4 );
             MetadataDetails metadataDetails = new MetadataDetails( "btAnaTxLevel" );
-            metadataDetails.Enums = flagNames;
+            metadataDetails.Enums = attenuationNames;
 
-            // Sub-struct order follows STRUCT_INDEX_BASIC (0), STRUCT_INDEX_ENHANCED (1) and
-            // STRUCT_INDEX_DBM (2). Reordering the metadata would bind the editors to the wrong
+            // Sub-struct order follows STRUCT_INDEX_BASIC, STRUCT_INDEX_ENHANCED and
+            // STRUCT_INDEX_DBM. Reordering the metadata would bind the editors to the wrong
             // fields.
-            Metadata metadataBasic = metadata.Details.StructFields[ 0 ].MetaData;
+            Metadata metadataBasic = metadata.Details.StructFields[ STRUCT_INDEX_BASIC ].MetaData;
 
-            StructField structFieldBasicAttenuation = metadataBasic.Details.StructFields[ 0 ];
+            StructField structFieldBasicAttenuation = metadataBasic.Details.StructFields[ STRUCT_INDEX_BT_ANA_TX_LEVEL ];
             // This replaces the enum list in the metadata passed in, not in a copy, so other users
             // of that metadata see "Less"/"More" too.
-            structFieldBasicAttenuation.MetaData.Details.Enums = flagNames;
+            structFieldBasicAttenuation.MetaData.Details.Enums = attenuationNames;
             enumComboBasicAttenuation.Metadata = structFieldBasicAttenuation.MetaData;
 
-            StructField structFieldBasicQPAC = metadataBasic.Details.StructFields[ 1 ];
+            StructField structFieldBasicQPAC = metadataBasic.Details.StructFields[ STRUCT_INDEX_QPAC ];
             numberUpDownBasicQPAC.FieldWidth = structFieldBasicQPAC.ElemBitWidth;
             numberUpDownBasicQPAC.Metadata = structFieldBasicQPAC.MetaData;
 
@@ -614,19 +614,19 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
             // Enhanced.
             //
 
-            Metadata metadataEnhanced = metadata.Details.StructFields[ 1 ].MetaData;
+            Metadata metadataEnhanced = metadata.Details.StructFields[ STRUCT_INDEX_ENHANCED ].MetaData;
 
-            StructField structFieldEnhancedAttenuation = metadataEnhanced.Details.StructFields[ 0 ];
-            structFieldEnhancedAttenuation.MetaData.Details.Enums = flagNames;
+            StructField structFieldEnhancedAttenuation = metadataEnhanced.Details.StructFields[ STRUCT_INDEX_BT_ANA_TX_LEVEL ];
+            structFieldEnhancedAttenuation.MetaData.Details.Enums = attenuationNames;
             enumComboEnhAttenuation.Metadata = structFieldEnhancedAttenuation.MetaData;
 
-            StructField structFieldEnhancedQPAC = metadataEnhanced.Details.StructFields[ 1 ];
+            StructField structFieldEnhancedQPAC = metadataEnhanced.Details.StructFields[ STRUCT_INDEX_QPAC ];
             numberUpDownEnhQPAC.FieldWidth = structFieldEnhancedQPAC.ElemBitWidth;
             numberUpDownEnhQPAC.Metadata = structFieldEnhancedQPAC.MetaData;
 
-            // Index 4 matches STRUCT_INDEX_PRE_DISTORT. Indices 2 and 3 (is_edr, pulse_shaping)
-            // get no metadata: pulse shaping is a plain CheckBox and is_edr is forced in SetValue.
-            StructField structFieldEnhancedPreDistort = metadataEnhanced.Details.StructFields[ 4 ];
+            // STRUCT_INDEX_IS_EDR and STRUCT_INDEX_PULSE_SHAPING get no metadata: pulse shaping is
+            // a plain CheckBox and is_edr is forced in SetValue.
+            StructField structFieldEnhancedPreDistort = metadataEnhanced.Details.StructFields[ STRUCT_INDEX_PRE_DISTORT ];
             numberUpDownEnhPreDistort.FieldWidth = structFieldEnhancedPreDistort.ElemBitWidth;
             numberUpDownEnhPreDistort.Metadata = structFieldEnhancedPreDistort.MetaData;
 
@@ -634,11 +634,11 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
             // dBm.
             //
 
-            StructField structFieldEnhancedBm = metadata.Details.StructFields[ 2 ];
+            StructField structFieldDbm = metadata.Details.StructFields[ STRUCT_INDEX_DBM ];
             // Only the dBm width is negated here. The other number editors take ElemBitWidth as
             // given, replacing the negative widths set in the designer.
-            numberUpDownTxdBm.FieldWidth = -structFieldEnhancedBm.ElemBitWidth;
-            numberUpDownTxdBm.Metadata = structFieldEnhancedBm.MetaData;
+            numberUpDownTxdBm.FieldWidth = -structFieldDbm.ElemBitWidth;
+            numberUpDownTxdBm.Metadata = structFieldDbm.MetaData;
 
             MessageHandler.DebugExit( false );
             return false;
