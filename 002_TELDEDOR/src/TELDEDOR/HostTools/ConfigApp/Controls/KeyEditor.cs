@@ -429,16 +429,14 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                 // refresh.
                 if (values.Value == null)
                 {
-                    KeyValuePair<string, object> values2 =
+                    KeyValuePair<string, object> emptyValue =
                         this.MakeEmptyValue(mNodeData.Metadata);
 
                     foreach (ValueEditorBase ve in panelValueEditor.Controls)
                     {
-                        KeyValuePair<string, object> values3 = ve.Value;
-
-                        if (values3.Value == null)
+                        if (ve.Value.Value == null)
                         {
-                            ve.Value = values2;
+                            ve.Value = emptyValue;
                         }
                     }
                 }
@@ -449,12 +447,12 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                     // stays, and gets an empty value when no element is stored.
                     if (mNodeData.Metadata.IsArray)
                     {
-                        object[] values2 = (object[]) values.Value;
+                        object[] elements = (object[]) values.Value;
 
                         panelValueEditor.SuspendLayout();
 
                         for (int ii = panelValueEditor.Controls.Count;
-                             ii < values2.Length;
+                             ii < elements.Length;
                              ii++)
                         {
                             this.AddValueEditor();
@@ -462,20 +460,20 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
 
                         panelValueEditor.ResumeLayout();
 
-                        for (int ii = 0; ii < values2.Length; ii++)
+                        for (int ii = 0; ii < elements.Length; ii++)
                         {
                             ValueEditorBase ve =
                                 panelValueEditor.Controls[ii] as ValueEditorBase;
 
                             // Each stored element is itself a name/value pair; element order
                             // follows the editor child order.
-                            ve.Value = (KeyValuePair<string, object>) (values2[ii]);
+                            ve.Value = (KeyValuePair<string, object>) (elements[ii]);
                             ve.Refresh();
                         }
 
-                        while (panelValueEditor.Controls.Count > Math.Max(1, values2.Length))
+                        while (panelValueEditor.Controls.Count > Math.Max(1, elements.Length))
                         {
-                            Control extra = panelValueEditor.Controls[values2.Length];
+                            Control extra = panelValueEditor.Controls[elements.Length];
 
                             if (extra == mActiveValueEditor)
                             {
@@ -485,7 +483,7 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                             extra.Dispose();
                         }
 
-                        for (int ii = values2.Length; 
+                        for (int ii = elements.Length; 
                              ii < panelValueEditor.Controls.Count; 
                              ii++)
                         {

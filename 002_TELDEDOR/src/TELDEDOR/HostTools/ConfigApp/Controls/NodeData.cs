@@ -53,15 +53,15 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
         {
             MessageHandler.DebugEntry();
 
-            // 0xffff is the result when layerIndex is outside Default..Firmware, or when nothing
+            // Invalid is the result when layerIndex is outside Default..Firmware, or when nothing
             // is found and there is no default.
-            var retval = (LayerIndex)0xffff;
-            if ((int)LayerIndex.Default <= (int)layerIndex && (int)layerIndex <= (int)LayerIndex.Firmware)
+            var retval = LayerIndex.Invalid;
+            if (LayerIndex.Default <= layerIndex && layerIndex <= LayerIndex.Firmware)
             {
                 // The search starts at layerIndex itself, so a populated layerIndex returns
                 // itself. The loop stops at Default without calling HasValue there. For example,
                 // with layers 3 and 7 populated, 9 gives 7, 7 gives 7, and 2 gives Default.
-                for (retval = layerIndex; (int)LayerIndex.Default < (int)retval; retval--)
+                for (retval = layerIndex; LayerIndex.Default < retval; retval--)
                 {
                     if (mFrameworkFacade.HasValue(mSubsystem, mMetadata.Psid, (int)retval))
                     {
@@ -73,7 +73,7 @@ namespace TELDEDOR.HostTools.ConfigApp.Controls
                 // itself. The default is tested with HasDefault here.
                 if (retval == LayerIndex.Default && !mFrameworkFacade.HasDefault(mSubsystem, mMetadata.Psid))
                 {
-                    retval = (LayerIndex)0xffff;
+                    retval = LayerIndex.Invalid;
                 }
             }
 
