@@ -1712,7 +1712,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             MessageHandler.DebugExit();
         }
 
-        private void whiteListTextBox_ValueChanged(object sender, System.EventArgs e)
+        private void whiteListNumericUpDown_ValueChanged(object sender, System.EventArgs e)
         {
             MessageHandler.DebugEntry();
             mPageEdited = true;
@@ -1721,7 +1721,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             MessageHandler.DebugExit();
         }
 
-        private void maxConnChannelsTextBox_ValueChanged(object sender, System.EventArgs e)
+        private void maxConnChannelsNumericUpDown_ValueChanged(object sender, System.EventArgs e)
         {
             MessageHandler.DebugEntry();
             mPageEdited = true;
@@ -1754,7 +1754,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             MessageHandler.DebugExit();
         }
 
-        private void aprivateKeyFileTextBox_TextChanged(object sender, System.EventArgs e)
+        private void privateKeyFileTextBox_TextChanged(object sender, System.EventArgs e)
         {
             MessageHandler.DebugEntry();
             mPageEdited = true;
@@ -1854,7 +1854,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             MessageHandler.DebugExit();
         }
 
-        private void heapExtSizeTextBox_ValueChanged(object sender, System.EventArgs e)
+        private void heapExtSizeNumericUpDown_ValueChanged(object sender, System.EventArgs e)
         {
             MessageHandler.DebugEntry();
             mHeapExtSize = Convert.ToInt16(this.numUpDownHeapExtSize.Value);
@@ -2424,7 +2424,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             this.numUpDownHeapExtSize.Name = "numUpDownHeapExtSize";
             this.numUpDownHeapExtSize.Size = new System.Drawing.Size(130, 20);
             this.numUpDownHeapExtSize.TabIndex = 33;
-            this.numUpDownHeapExtSize.ValueChanged += new System.EventHandler(this.heapExtSizeTextBox_ValueChanged);
+            this.numUpDownHeapExtSize.ValueChanged += new System.EventHandler(this.heapExtSizeNumericUpDown_ValueChanged);
             // 
             // numUpDownMaxConnChannels
             // 
@@ -2437,7 +2437,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             this.numUpDownMaxConnChannels.Name = "numUpDownMaxConnChannels";
             this.numUpDownMaxConnChannels.Size = new System.Drawing.Size(130, 20);
             this.numUpDownMaxConnChannels.TabIndex = 32;
-            this.numUpDownMaxConnChannels.ValueChanged += new System.EventHandler(this.maxConnChannelsTextBox_ValueChanged);
+            this.numUpDownMaxConnChannels.ValueChanged += new System.EventHandler(this.maxConnChannelsNumericUpDown_ValueChanged);
             // 
             // numUpDownWhiteList
             // 
@@ -2450,7 +2450,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             this.numUpDownWhiteList.Name = "numUpDownWhiteList";
             this.numUpDownWhiteList.Size = new System.Drawing.Size(130, 20);
             this.numUpDownWhiteList.TabIndex = 31;
-            this.numUpDownWhiteList.ValueChanged += new System.EventHandler(this.whiteListTextBox_ValueChanged);
+            this.numUpDownWhiteList.ValueChanged += new System.EventHandler(this.whiteListNumericUpDown_ValueChanged);
             // 
             // numUpDownMaxMtu
             // 

@@ -160,7 +160,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             0,
             0,
             0});
-            this.numUpDownStoreId.ValueChanged += new System.EventHandler(this.storeIdTextBox_ValueChanged);
+            this.numUpDownStoreId.ValueChanged += new System.EventHandler(this.storeIdNumericUpDown_ValueChanged);
             // 
             // numUpDownStoreSize
             // 

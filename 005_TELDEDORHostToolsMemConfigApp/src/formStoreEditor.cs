@@ -271,7 +271,7 @@ namespace TELDEDOR.HostTools.MemConfigApp
             MessageHandler.DebugExit ();
         }
 
-        private void storeIdTextBox_ValueChanged(object sender, EventArgs e)
+        private void storeIdNumericUpDown_ValueChanged(object sender, EventArgs e)
         {
             MessageHandler.DebugEntry ();
 
