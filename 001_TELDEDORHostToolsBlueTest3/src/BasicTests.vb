@@ -171,7 +171,7 @@ Public Class readPIOTest32
     Public Sub New()
         ' Same id and name as the 16-bit variant, so either class fills the same "Read PIO"
         ' slot.
-        MyBase.New(58, "Read PIO")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_READ_PIO, "Read PIO")
 
         Parameters.Add(New TestParameter("Map Mask (hex)", &HFFF0000UL, TestParameter.eDataType.dtUInt32_HEX))
     End Sub
@@ -196,7 +196,7 @@ Public Class readPIOTest16
     Inherits PIOTest16
 
     Public Sub New()
-        MyBase.New(58, "Read PIO")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_READ_PIO, "Read PIO")
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -219,7 +219,7 @@ Public Class setPIOTest32
     Public Sub New()
         ' Same id and name as the 16-bit variant, so either class fills the same "Set PIO"
         ' slot.
-        MyBase.New(57, "Set PIO")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_SET_PIO, "Set PIO")
 
         Parameters.Add(New TestParameter("Map Mask (hex)", &HFFF0000UL, TestParameter.eDataType.dtUInt32_HEX))
         Parameters.Add(New TestParameter("PIO Mask (hex)", &HFFFFFFFUL, TestParameter.eDataType.dtUInt32_HEX))
@@ -253,7 +253,7 @@ Public Class setPIOTest16
     Inherits PIOTest16
 
     Public Sub New()
-        MyBase.New(57, "Set PIO")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_SET_PIO, "Set PIO")
 
         Parameters.Add(New TestParameter("Mask (hex)", &HFFFF, TestParameter.eDataType.dtUInt16_HEX))
 
@@ -285,7 +285,7 @@ Public Class readChipVersionTest
     Inherits Test
 
     Public Sub New()
-        MyBase.New(60, "Read chip version")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_READ_FW_VERSION, "Read chip version")
     End Sub
 
     Protected Overrides Function GetReport() As String
@@ -308,7 +308,7 @@ Public Class setXtalOffsetTest
     Private ReadOnly mSupported As Boolean
 
     Public Sub New()
-        MyBase.New(65, "Set Xtal Offset")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_SET_XTAL_OFFSET, "Set Xtal Offset")
 
         Parameters.Add(New TestParameter("Nominal Freq. (MHz)", 2441.0, TestParameter.eDataType.dtFloat))
         Parameters.Add(New TestParameter("Actual Freq. (MHz)", 2441.0, TestParameter.eDataType.dtFloat))
@@ -319,7 +319,7 @@ Public Class setXtalOffsetTest
         Dim pskeyVal(1) As UInt16
         Dim storageType As UInt16
         Dim retVal As Integer
-        retVal = TestEngine.psRead(TestEngine.truetest_handle, PSKEY_ANA_FTRIM_OFFSET, &H4, 1, pskeyVal, storageType)
+        retVal = TestEngine.psRead(TestEngine.truetest_handle, PSKEY_ANA_FTRIM_OFFSET, PS_STORES_R, 1, pskeyVal, storageType)
         mSupported = (retVal = TestEngine.BTRC_SUCCESS)
     End Sub
 
@@ -415,12 +415,12 @@ Public Class getFreqOffsetTest
 
     Public Sub New()
         MyBase.New(65, "Get Freq. Offset")
-        Parameters.Add(New TestParameter("Nominal Freq. (MHz)", 2441, TestParameter.eDataType.dtUInt32))
+        Parameters.Add(New TestParameter("Nominal Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.dtUInt32))
 
         Dim rssiDbm As Double
 
         ' Determine if the platform is supported
-        If TestEngine.ChipFamily <> 1 _
+        If TestEngine.ChipFamily <> eChipFamily.BC04 _
                 OrElse TestEngine.refEpGetRssiDbm(TestEngine.truetest_handle, _
                 DEFAULT_LO_FREQ, 50.0, rssiDbm) <> TestEngine.BTRC_SUCCESS Then
             mSupported = False
@@ -467,8 +467,7 @@ Public Class getFreqOffsetTest
     ''' negative ppm gives a negative offset.
     ''' </summary>
     Private Function PpmToKhzOffset(ByVal freqKhz As UInt32, ByVal ppm As Double) As Double
-        Dim offset As Double = freqKhz * ppm / 1000000
-        Return offset
+        Return freqKhz * ppm / 1000000
     End Function
 End Class
 
@@ -480,13 +479,13 @@ Public Class setHcFreqTrimTest
     Private ReadOnly mSupported As Boolean
 
     Public Sub New()
-        MyBase.New(66, "Set Freq. trim")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_SET_HC_XTAL_TRIM, "Set Freq. trim")
 
         ' The trim is entered as one byte but passed as UInt16.
         Parameters.Add(New TestParameter("Freq. Trim (hex)", &H32, TestParameter.eDataType.dtUInt8_HEX))
 
         ' Determine if the platform is supported
-        If TestEngine.ChipFamily <> 4 Then
+        If TestEngine.ChipFamily <> eChipFamily.HYDRA Then
             mSupported = False
         Else
             mSupported = True
@@ -518,7 +517,7 @@ Public Class radioStatusFullTest
     Inherits radioTest
 
     Sub New()
-        MyBase.New(39, "RADIO STATUS FULL")
+        MyBase.New(Test.TestIDs.RADIOTEST_RADIO_STATUS_ARRAY, "RADIO STATUS FULL")
 
         mRequiresHq = True
     End Sub
@@ -559,7 +558,7 @@ Public Class provokeFaultTest
     Private faultToProvoke As UInt16
 
     Public Sub New()
-        MyBase.New(59, "Provoke Fault")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_PROVOKE_FAULT, "Provoke Fault")
 
         Parameters.Add(New TestParameter("Fault (hex)", 0, TestParameter.eDataType.dtUInt8_HEX))
         mRequiresHq = True
@@ -586,7 +585,7 @@ Public Class enableDUTModeTest
     Private extraResult As String
 
     Public Sub New()
-        MyBase.New(61, "ENABLE DUT MODE")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_ENABLE_DUT_MODE, "ENABLE DUT MODE")
         extraResult = ""
     End Sub
 
@@ -672,7 +671,7 @@ End Class
 Public Class bleRadioTxTest
     Inherits bleRadioTest
     Sub New()
-        MyBase.New(62, "BLE TEST TX")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_BLE_TEST_TX, "BLE TEST TX")
         Parameters.Add(New TestParameter("Channel (0-39)", 0, TestParameter.eDataType.dtUInt32))
         Parameters.Add(New TestParameter("Length (0-37)", 37, TestParameter.eDataType.dtUInt32))
         Parameters.Add(New TestParameter("Bit pattern (0-7)", 0, TestParameter.eDataType.dtUInt32))
@@ -696,7 +695,7 @@ End Class
 Public Class bleRadioRxTest
     Inherits bleRadioTest
     Sub New()
-        MyBase.New(63, "BLE TEST RX")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_BLE_TEST_RX, "BLE TEST RX")
         Parameters.Add(New TestParameter("Channel (0-39)", 0, TestParameter.eDataType.dtUInt32))
         Parameters.Add(New TestParameter("Report Int (s)", 0, TestParameter.eDataType.dtUInt32))
         mRequiresHq = True
@@ -740,7 +739,7 @@ End Class
 Public Class bleRadioEndTest
     Inherits bleRadioTest
     Sub New()
-        MyBase.New(64, "BLE TEST END")
+        MyBase.New(Test.TestIDs.NOT_RADIOTEST_BLE_TEST_END, "BLE TEST END")
     End Sub
 
     Public Overrides Function PerformTest() As Integer

@@ -41,13 +41,13 @@ Public Class BlueTest3App
     End Sub
 
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
-        Dim s As String = ""
-        ' IsDllValid puts the reason for failure in s. End stops the process at once, so none of
-        ' the menu setup below runs.
-        If Not BlueTest3Control.IsDllValid(s) Then
+        Dim errorMessage As String = ""
+        ' IsDllValid puts the reason for failure in errorMessage. End stops the process at once,
+        ' so none of the menu setup below runs.
+        If Not BlueTest3Control.IsDllValid(errorMessage) Then
             ' The message reads "Program cannot continue", then a blank line, then the reason.
-            s = String.Format("Program cannot continue{0}{0}{1}", vbCrLf, s)
-            MsgBox(s, MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly)
+            errorMessage = String.Format("Program cannot continue{0}{0}{1}", vbCrLf, errorMessage)
+            MsgBox(errorMessage, MsgBoxStyle.Critical Or MsgBoxStyle.OkOnly)
             End
         End If
         'attach the context menu
@@ -58,11 +58,10 @@ Public Class BlueTest3App
         AddHandler Me.ContextMenu.MenuItems(0).Click, AddressOf Me.menuAbout_Click
         ' Get the system menu
         Dim hSysMenu As Integer = GetSystemMenu(Me.Handle.ToInt32, False)
-        Dim lRet As Integer
         ' Add a separator before adding our custom item
-        lRet = AppendMenu(hSysMenu, BlueTest3App.MF_SEPARATOR, 0, Nothing)
+        AppendMenu(hSysMenu, BlueTest3App.MF_SEPARATOR, 0, Nothing)
         ' Flags of 0 append a plain text item. IDM_ABOUT is the ID that WndProc checks for.
-        lRet = AppendMenu(hSysMenu, 0, BlueTest3App.IDM_ABOUT, BlueTest3App.IDS_ABOUT)
+        AppendMenu(hSysMenu, 0, BlueTest3App.IDM_ABOUT, BlueTest3App.IDS_ABOUT)
         ' The help file is looked up in a help folder next to the executable.
         Me.BlueTest3Control1.HelpFilePath = Application.StartupPath & "\help\bluetest3.chm"
         MyBase.OnLoad(e)

@@ -105,7 +105,7 @@ Partial Public Class BlueTest3Control
     End Sub
 
     Private Sub BlueTest3Control1_ConnectionSuccess(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.ConnectionSuccess
-        If TestEngine.ChipFamily = 4 Then
+        If TestEngine.ChipFamily = Common.Transport.eChipFamily.HYDRA Then
             'For HYDRA no warm and cold reset
             ButtonUser1.Visible = False
             ButtonUser2.Visible = False

@@ -46,7 +46,7 @@ Public MustInherit Class rxDataTest
         If retVal = 1 Then
             ' Indices 0 to 2 are packet counts; 3 and 4 are both printed under RSSI.
             reportStr = String.Format("RXPKTSTATS: NP: {0}, NGP: {1}, NCP: {2}, RSSI: {3},{4}.", dataArrayUS(0), dataArrayUS(1), dataArrayUS(2), dataArrayUS(3), dataArrayUS(4))
-            mReporter.Report(0, reportStr)
+            mReporter.Report(IReporter.ReportWindows.Bluetest, reportStr)
         End If
         Return retVal
     End Function
@@ -57,10 +57,10 @@ Public Class rxData1Test
     Inherits rxDataTest
 
     Public Sub New()
-        MyBase.new(8, "RXDATA1")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", 2441, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("hi-side", 0, CType(1, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("RX Attenuation", 0, CType(4, TestParameter.eDataType)))
+        MyBase.new(Test.TestIDs.RADIOTEST_RXDATA1, "RXDATA1")
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("hi-side", 0, TestParameter.eDataType.TYPE_UBYTE))
+        Parameters.Add(New TestParameter("RX Attenuation", 0, TestParameter.eDataType.TYPE_UINT))
     End Sub
     Public Overrides Function PerformTest() As Integer
 
@@ -84,10 +84,10 @@ Public Class rxData2Test
     Inherits rxDataTest
     'CountryCode, RF Port, Attenuation
     Public Sub New()
-        MyBase.new(9, "RXDATA2")
-        Parameters.Add(New TestParameter("Country Code", 0, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("hi-side", 0, CType(1, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("RX Attenuation", 0, CType(4, TestParameter.eDataType)))
+        MyBase.new(Test.TestIDs.RADIOTEST_RXDATA2, "RXDATA2")
+        Parameters.Add(New TestParameter("Country Code", 0, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("hi-side", 0, TestParameter.eDataType.TYPE_UBYTE))
+        Parameters.Add(New TestParameter("RX Attenuation", 0, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -138,17 +138,17 @@ Public MustInherit Class BERTest
         If retVal = 1 Then
             ' Window 0 gets a full labelled listing for every sample; any other active window
             ' gets one table row in window 1.
-            If mReporter.ActiveReportWindow = 0 Then
-                mReporter.Report(0, "Bits received                    " & Format(dataArrayUI(0), "D"))
-                mReporter.Report(0, "Bits in error                       " & Format(dataArrayUI(1), "D"))
-                mReporter.Report(0, "Access code bit errors     " & Format(dataArrayUI(2), "D"))
-                mReporter.Report(0, "Packets received             " & Format(dataArrayUI(3), "D"))
-                mReporter.Report(0, "Packets expected            " & Format(dataArrayUI(4), "D"))
-                mReporter.Report(0, "Packets w/ header error  " & Format(dataArrayUI(5), "D"))
-                mReporter.Report(0, "Packets w/ CRC error      " & Format(dataArrayUI(6), "D"))
-                mReporter.Report(0, "Packets w/ uncorr errors " & Format(dataArrayUI(7), "D"))
-                mReporter.Report(0, "Sync timeouts                  " & Format(dataArrayUI(8), "D"))
-                mReporter.Report(0, "==================================")
+            If mReporter.ActiveReportWindow = IReporter.ReportWindows.Bluetest Then
+                mReporter.Report(IReporter.ReportWindows.Bluetest, "Bits received                    " & Format(dataArrayUI(0), "D"))
+                mReporter.Report(IReporter.ReportWindows.Bluetest, "Bits in error                       " & Format(dataArrayUI(1), "D"))
+                mReporter.Report(IReporter.ReportWindows.Bluetest, "Access code bit errors     " & Format(dataArrayUI(2), "D"))
+                mReporter.Report(IReporter.ReportWindows.Bluetest, "Packets received             " & Format(dataArrayUI(3), "D"))
+                mReporter.Report(IReporter.ReportWindows.Bluetest, "Packets expected            " & Format(dataArrayUI(4), "D"))
+                mReporter.Report(IReporter.ReportWindows.Bluetest, "Packets w/ header error  " & Format(dataArrayUI(5), "D"))
+                mReporter.Report(IReporter.ReportWindows.Bluetest, "Packets w/ CRC error      " & Format(dataArrayUI(6), "D"))
+                mReporter.Report(IReporter.ReportWindows.Bluetest, "Packets w/ uncorr errors " & Format(dataArrayUI(7), "D"))
+                mReporter.Report(IReporter.ReportWindows.Bluetest, "Sync timeouts                  " & Format(dataArrayUI(8), "D"))
+                mReporter.Report(IReporter.ReportWindows.Bluetest, "==================================")
 
             Else
                 Dim BER As Double
@@ -162,10 +162,10 @@ Public MustInherit Class BERTest
                 ' window 1 is cleared and the header rewritten each time, keeping at most 14
                 ' data rows under one header.
                 If BERCount = 0 Then
-                    mReporter.Clear(1)
+                    mReporter.Clear(IReporter.ReportWindows.Results)
                     ' Column order must match the order the counts are appended below; index 1
                     ' has no column of its own.
-                    mReporter.Report(1, "%BER  #Bit    #ACErr  #RPkt   #EPkt   #Hdr    #CRC    #Uncorr #Sync")
+                    mReporter.Report(IReporter.ReportWindows.Results, "%BER  #Bit    #ACErr  #RPkt   #EPkt   #Hdr    #CRC    #Uncorr #Sync")
                 End If
                 ' Each column is left-aligned to the width used in the header, 6 characters
                 ' for %BER and 8 for each count. Index 1, bits in error, appears only through
@@ -179,7 +179,7 @@ Public MustInherit Class BERTest
                 reportStr = reportStr & String.Format("{0,-8:d}", dataArrayUI(6))
                 reportStr = reportStr & String.Format("{0,-8:d}", dataArrayUI(7))
                 reportStr = reportStr & String.Format("{0,-8:d}", dataArrayUI(8))
-                mReporter.Report(1, reportStr)
+                mReporter.Report(IReporter.ReportWindows.Results, reportStr)
                 ' The counter advances only for rows written to the table, never for the
                 ' window-0 listing.
                 BERCount = BERCount + 1
@@ -201,11 +201,11 @@ Public Class BER1Test
     Inherits BERTest
 
     Public Sub New()
-        MyBase.New(19, "BIT ERR1")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", 2441, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("hi-side", 0, CType(1, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("RX Attenuation", 0, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Sample Size", 10000, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_BER1, "BIT ERR1")
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("hi-side", 0, TestParameter.eDataType.TYPE_UBYTE))
+        Parameters.Add(New TestParameter("RX Attenuation", 0, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Sample Size", 10000, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -230,11 +230,11 @@ Public Class BER2Test
     'CountryCode, RF Port, Attenuation, Sample Size
 
     Public Sub New()
-        MyBase.New(20, "BIT ERR2")
-        Parameters.Add(New TestParameter("Country Code", 0, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("hi-side", 0, CType(1, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("RX Attenuation", 0, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Sample Size", 10000, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_BER2, "BIT ERR2")
+        Parameters.Add(New TestParameter("Country Code", 0, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("hi-side", 0, TestParameter.eDataType.TYPE_UBYTE))
+        Parameters.Add(New TestParameter("RX Attenuation", 0, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Sample Size", 10000, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -255,10 +255,10 @@ End Class
 Public Class BERLoopBackTest
     Inherits BERTest
     Public Sub New()
-        MyBase.New(26, "BER LOOP BACK")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", 2441, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Power (Ext,Int)", 65330, CType(8, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Sample Size", 10000, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_BER_LOOP_BACK, "BER LOOP BACK")
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Power (Ext,Int)", DEFAULT_POWER, TestParameter.eDataType.TYPE_ULONG))
+        Parameters.Add(New TestParameter("Sample Size", 10000, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     ''--------------------------------------------------------------------------
@@ -289,9 +289,9 @@ Public Class loopBackTest     ' BT HCI
     Inherits radioTest
 
     Public Sub New()
-        MyBase.New(21, "LOOP BACK")
-        Parameters.Add(New TestParameter("LO Freq. (MHz)", 2441, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Power (Ext,Int)", 65330, CType(8, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_LOOP_BACK, "LOOP BACK")
+        Parameters.Add(New TestParameter("LO Freq. (MHz)", DEFAULT_LO_FREQ, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Power (Ext,Int)", DEFAULT_POWER, TestParameter.eDataType.TYPE_ULONG))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -316,10 +316,10 @@ Public Class cfgFreqTest
     Inherits radioTest       'add inheriting class if applicable
 
     Public Sub New()
-        MyBase.New(22, "CFG FREQ")
-        Parameters.Add(New TestParameter("TX/RX Int (us)", 1250, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Loopback (us)", 1875, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Report Int (s)", 1, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_FREQ, "CFG FREQ")
+        Parameters.Add(New TestParameter("TX/RX Int (us)", 1250, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Loopback (us)", 1875, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Report Int (s)", 1, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -342,12 +342,12 @@ Public Class cfgFreqMsTest
     Inherits radioTest       'add inheriting class if applicable
 
     Public Sub New()
-        MyBase.New(50, "CFG FREQ MS")
-        Parameters.Add(New TestParameter("TX/RX Int (us)", 1250, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Loopback (us)", 1875, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_FREQ_MS, "CFG FREQ MS")
+        Parameters.Add(New TestParameter("TX/RX Int (us)", 1250, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Loopback (us)", 1875, TestParameter.eDataType.TYPE_UINT))
         ' Milliseconds here, against seconds in cfgFreqTest; the default of 1000 ms matches
         ' that class's 1 s default.
-        Parameters.Add(New TestParameter("Report Int (ms)", 1000, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Report Int (ms)", 1000, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -373,9 +373,9 @@ Public Class cfgPktTest
     Inherits radioTest    'add inheriting class if applicable
 
     Public Sub New()
-        MyBase.New(23, "CFG PKT")
-        Parameters.Add(New TestParameter("Packet Type", 4, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Packet Size", 27, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_PKT, "CFG PKT")
+        Parameters.Add(New TestParameter("Packet Type", 4, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Packet Size", 27, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -398,9 +398,9 @@ Public Class cfgBERTest     ' BT HCI
     Inherits radioTest
 
     Public Sub New()
-        MyBase.New(24, "CFG BIT ERR")
-        Parameters.Add(New TestParameter("Sample Size", 1600000, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Reset", 0, CType(1, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_BIT_ERR, "CFG BIT ERR")
+        Parameters.Add(New TestParameter("Sample Size", 1600000, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Reset", 0, TestParameter.eDataType.TYPE_UBYTE))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -415,8 +415,8 @@ Public Class cfgTxPaAttenTest
     Inherits radioTest    'add inheriting class if applicable
 
     Public Sub New()
-        MyBase.New(49, "CFG TX PA ATTEN")
-        Parameters.Add(New TestParameter("TX PA Atten", 0, CType(5, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_TX_PA_ATTEN, "CFG TX PA ATTEN")
+        Parameters.Add(New TestParameter("TX PA Atten", 0, TestParameter.eDataType.TYPE_SHORT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -432,8 +432,8 @@ End Class
 Public Class cfgTxIfTest
     Inherits radioTest
     Public Sub New()
-        MyBase.New(27, "CFG TX IF")
-        Parameters.Add(New TestParameter("IF Offset", 0, CType(6, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_TX_IF, "CFG TX IF")
+        Parameters.Add(New TestParameter("IF Offset", 0, TestParameter.eDataType.TYPE_INT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -465,8 +465,8 @@ Public Class cfgXTALFtrimTest
     Public Sub New()
 
 
-        MyBase.New(29, "CFG XTAL FTRIM")
-        Parameters.Add(New TestParameter("Crystal Trim (hex)", 32, CType(3, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_XTAL_FTRIM, "CFG XTAL FTRIM")
+        Parameters.Add(New TestParameter("Crystal Trim (hex)", 32, TestParameter.eDataType.TYPE_HEX))
 
         ' Declared with upper bound 1, so value has two elements.
         Dim value(1) As UInt16
@@ -474,7 +474,7 @@ Public Class cfgXTALFtrimTest
         ' The read happens once, here in the constructor, so support is decided for the device
         ' connected when this object is built and is not checked again.
         Dim targetStatus As Integer = TestEngine.psRead(TestEngine.truetest_handle, _
-            PSKEY_ANA_FTRIM, 4, 1, value, status)
+            PSKEY_ANA_FTRIM, PS_STORES_R, 1, value, status)
 
         ' Only a return of 1 counts as supported; status is not examined.
         If targetStatus = 1 Then
@@ -514,9 +514,9 @@ Public Class cfgUapLapTest
     Inherits radioTest   'add inheriting class if applicable
 
     Public Sub New()
-        MyBase.New(30, "CFG UAP/LAP")
-        Parameters.Add(New TestParameter("UAP (hex)", &H6B, CType(3, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("LAP (hex)", &HC6967E, CType(3, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_UAP_LAP, "CFG UAP/LAP")
+        Parameters.Add(New TestParameter("UAP (hex)", &H6B, TestParameter.eDataType.TYPE_HEX))
+        Parameters.Add(New TestParameter("LAP (hex)", &HC6967E, TestParameter.eDataType.TYPE_HEX))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -540,8 +540,8 @@ End Class
 Public Class cfgIqTrimTest
     Inherits radioTest    'add inheriting class if applicable
     Public Sub New()
-        MyBase.New(32, "CFG IQ TRIM")
-        Parameters.Add(New TestParameter("IQ Trim (hex)", 329, CType(3, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_IQ_TRIM, "CFG IQ TRIM")
+        Parameters.Add(New TestParameter("IQ Trim (hex)", 329, TestParameter.eDataType.TYPE_HEX))
     End Sub
     Public Overrides Function PerformTest() As Integer
         Return TestEngine.radiotestCfgIqTrim(TestEngine.truetest_handle, _
@@ -564,10 +564,10 @@ End Class
 Public Class cfgTxTrimTest
     Inherits radioTest      'add inheriting class if applicable
     Public Sub New()
-        MyBase.New(33, "CFG TX TRIM")
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_TX_TRIM, "CFG TX TRIM")
         ' The 0-7 range is stated only in the label; nothing in this class limits the value
         ' before it is sent.
-        Parameters.Add(New TestParameter("Trim (0-7)", 7, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Trim (0-7)", 7, TestParameter.eDataType.TYPE_UINT))
     End Sub
     Public Overrides Function PerformTest() As Integer
         Return TestEngine.radiotestCfgTxTrim(TestEngine.truetest_handle, _
@@ -591,10 +591,10 @@ Public Class cfgLoLvlTest
     Inherits radioTest  'add inheriting class if applicable
 
     Public Sub New()
-        MyBase.New(35, "CFG LO LVL")
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_LO_LVL, "CFG LO LVL")
         ' The 0-15 range is stated only in the label; nothing in this class limits the value
         ' before it is sent.
-        Parameters.Add(New TestParameter("LO level (0-15)", 13, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("LO level (0-15)", 13, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -618,14 +618,14 @@ End Class
 Public Class cfgHoppingSeqTest
     Inherits radioTest  'add inheriting class if applicable
     Public Sub New()
-        MyBase.New(45, "CFG HOPPING SEQ")
-        Parameters.Add(New TestParameter("Channels 15-0", 65535, CType(2, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Channels 31-16", 65535, CType(2, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Channels 47-32", 65535, CType(2, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Channels 63-48", 65535, CType(2, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_CFG_HOPPING_SEQUENCE, "CFG HOPPING SEQ")
+        Parameters.Add(New TestParameter("Channels 15-0", 65535, TestParameter.eDataType.TYPE_USHORT))
+        Parameters.Add(New TestParameter("Channels 31-16", 65535, TestParameter.eDataType.TYPE_USHORT))
+        Parameters.Add(New TestParameter("Channels 47-32", 65535, TestParameter.eDataType.TYPE_USHORT))
+        Parameters.Add(New TestParameter("Channels 63-48", 65535, TestParameter.eDataType.TYPE_USHORT))
         ' Only the 15 channels 64 to 78 live in this word, so bit 15 stays clear and 32767 is
         ' the full mask.
-        Parameters.Add(New TestParameter("Channels 78-64", 32767, CType(2, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Channels 78-64", 32767, TestParameter.eDataType.TYPE_USHORT))
 
     End Sub
     Public Overrides Function PerformTest() As Integer
@@ -649,7 +649,7 @@ Public Class deepSleepTest     ' BT HCI
     Inherits radioTest
 
     Public Sub New()
-        MyBase.New(10, "DEEP SLEEP")
+        MyBase.New(Test.TestIDs.RADIOTEST_DEEP_SLEEP, "DEEP SLEEP")
 
     End Sub
 
@@ -680,12 +680,12 @@ Public Class pcmLBTest
     Public Sub New()
         ' Chains to this class's own two-argument constructor so PCM Mode is added in one
         ' place; derived classes reach that constructor with their own id and name.
-        MyClass.New(11, "PCM LB")
+        MyClass.New(Test.TestIDs.RADIOTEST_PCM_LB, "PCM LB")
     End Sub
 
     Protected Sub New(ByVal id As Integer, ByVal name As String)
         MyBase.New(id, name)
-        Parameters.Add(New TestParameter("PCM Mode", 1, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("PCM Mode", 1, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -698,8 +698,8 @@ Public Class pcmLBIfTest
     Inherits pcmLBTest
 
     Public Sub New()
-        MyBase.New(53, "PCM LB")
-        Parameters.Add(New TestParameter("Interface", 0, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_PCM_LB_IF, "PCM LB")
+        Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -718,8 +718,8 @@ Public Class pcmLBHydTest
     Public Sub New()
         ' Same id and name as pcmLBIfTest, but this class derives from radioTest directly and
         ' so has only the Interface parameter.
-        MyBase.New(53, "PCM LB")
-        Parameters.Add(New TestParameter("Interface", 0, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_PCM_LB_IF, "PCM LB")
+        Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -746,12 +746,12 @@ Public Class pcmExtLBTest
     Public Sub New()
         ' Chains to this class's own two-argument constructor so PCM Mode is added in one
         ' place for this class and pcmExtLBIfTest.
-        MyClass.New(28, "PCM EXT LB")
+        MyClass.New(Test.TestIDs.RADIOTEST_PCM_EXT_LB, "PCM EXT LB")
     End Sub
 
     Protected Sub New(ByVal id As Integer, ByVal name As String)
         MyBase.New(id, name)
-        Parameters.Add(New TestParameter("PCM Mode", 1, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("PCM Mode", 1, TestParameter.eDataType.TYPE_UINT))
     End Sub
     Public Overrides Function PerformTest() As Integer
 
@@ -765,8 +765,8 @@ Public Class pcmExtLBIfTest
     Inherits pcmExtLBTest
 
     Public Sub New()
-        MyBase.New(55, "PCM EXT LB")
-        Parameters.Add(New TestParameter("Interface", 0, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_PCM_EXT_LB_IF, "PCM EXT LB")
+        Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -784,8 +784,8 @@ Public Class pcmExtLBHydTest
     Inherits radioTest
     Public Sub New()
         ' Same id and name as pcmExtLBIfTest, but with only the Interface parameter.
-        MyBase.New(55, "PCM EXT LB")
-        Parameters.Add(New TestParameter("Interface", 0, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_PCM_EXT_LB_IF, "PCM EXT LB")
+        Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -804,12 +804,12 @@ Public Class stereoCodecLBTest
     Inherits radioTest
 
     Public Sub New()
-        MyBase.New(48, "STEREO CODEC LB")
-        Parameters.Add(New TestParameter("Sample Rate (Hz)", 8000, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Route (0-3)", 0, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_CODEC_STEREO_LB, "STEREO CODEC LB")
+        Parameters.Add(New TestParameter("Sample Rate (Hz)", 8000, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Route (0-3)", 0, TestParameter.eDataType.TYPE_UINT))
         ' Evaluated once at construction; a later change of ChipFamily does not change this
         ' instance's validity.
-        Me.mSupported = (TestEngine.ChipFamily = 1) ' Supported on chip family 1 only at this time
+        Me.mSupported = (TestEngine.ChipFamily = eChipFamily.BC04) ' Supported on chip family 1 only at this time
     End Sub
     ReadOnly mSupported As Boolean
 
@@ -837,10 +837,10 @@ Public Class settleTest     ' BT HCI
     Inherits radioTest      'add inheriting class if applicable
 
     Public Sub New()
-        MyBase.New(12, "SETTLE")
+        MyBase.New(Test.TestIDs.RADIOTEST_SETTLE, "SETTLE")
         ' The default range 0 to 78 covers the same 79 channels as the hopping mask.
-        Parameters.Add(New TestParameter("Start Channel", 0, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Finish Channel", 78, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Start Channel", 0, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Finish Channel", 78, TestParameter.eDataType.TYPE_UINT))
         mRequiresHq = True  ' Requires HQ to be running
     End Sub
 
@@ -867,14 +867,14 @@ Public Class pcmToneTest     ' BT HCI
     Public Sub New()
         ' Chains to this class's own two-argument constructor so the three tone parameters are
         ' added in one place for every derived class.
-        MyClass.New(41, "PCM TONE")
+        MyClass.New(Test.TestIDs.RADIOTEST_PCM_TONE, "PCM TONE")
     End Sub
 
     Protected Sub New(ByVal id As Integer, ByVal name As String)
         MyBase.New(id, name)
-        Parameters.Add(New TestParameter("Frequency (0-5)", 2, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Amplitude (0-8)", 6, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("DC offset", 0, CType(5, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Frequency (0-5)", 2, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Amplitude (0-8)", 6, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("DC offset", 0, TestParameter.eDataType.TYPE_SHORT))
 
     End Sub
     Public Overrides Function PerformTest() As Integer
@@ -887,8 +887,8 @@ Public Class pcmToneIfTest
     Inherits pcmToneTest
 
     Public Sub New()
-        MyBase.New(54, "PCM TONE")
-        Parameters.Add(New TestParameter("Interface", 0, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_PCM_TONE_IF, "PCM TONE")
+        Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -907,11 +907,11 @@ Public Class pcmToneHydTest
     Public Sub New()
         ' Same id and name as pcmToneIfTest, but this class has no DC offset parameter, which
         ' shifts Interface to index 2.
-        MyBase.New(54, "PCM TONE")
+        MyBase.New(Test.TestIDs.RADIOTEST_PCM_TONE_IF, "PCM TONE")
         ' The label gives 0-3 here, against 0-5 in pcmToneTest.
-        Parameters.Add(New TestParameter("Frequency (0-3)", 2, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Amplitude (0-8)", 6, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Interface", 0, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("Frequency (0-3)", 2, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Amplitude (0-8)", 6, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -931,8 +931,8 @@ Public Class pcmToneStereoTest
     Inherits pcmToneTest
 
     Public Sub New()
-        MyBase.New(51, "PCM TONE STEREO")
-        Parameters.Add(New TestParameter("Channel (0=L&R, 1=L, 2=R)", 0, CType(5, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_PCM_TONE_STEREO, "PCM TONE STEREO")
+        Parameters.Add(New TestParameter("Channel (0=L&R, 1=L, 2=R)", 0, TestParameter.eDataType.TYPE_SHORT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -948,10 +948,10 @@ Public Class pcmToneStereoHydTest
     Public Sub New()
         ' Same id and name as pcmToneStereoTest, but without DC offset, so Channel sits at
         ' index 2.
-        MyBase.New(51, "PCM TONE STEREO")
-        Parameters.Add(New TestParameter("Frequency (0-3)", 2, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Amplitude (0-8)", 6, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("Channel (0=L&R, 1=L, 2=R)", 0, CType(5, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_PCM_TONE_STEREO, "PCM TONE STEREO")
+        Parameters.Add(New TestParameter("Frequency (0-3)", 2, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Amplitude (0-8)", 6, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("Channel (0=L&R, 1=L, 2=R)", 0, TestParameter.eDataType.TYPE_SHORT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -977,15 +977,15 @@ Public Class pcmTimingInTest     ' BT HCI
     Public Sub New()
         ' Chains to the two-argument constructor so the PIO line and SYNC/CLK parameters are
         ' added in one place.
-        MyClass.New(43, "PCM TIMING IN")
+        MyClass.New(Test.TestIDs.RADIOTEST_PCM_TIMING_IN, "PCM TIMING IN")
     End Sub
     ''' <summary>
     ''' pcmTimingInIfTest relies on these two parameters sitting at indices 0 and 1.
     ''' </summary>
     Public Sub New(ByVal id As Integer, ByVal name As String)
         MyBase.New(id, name)
-        Parameters.Add(New TestParameter("PIO line out (0-7)", 0, CType(4, TestParameter.eDataType)))
-        Parameters.Add(New TestParameter("0=SYNC, 1=CLK", 0, CType(4, TestParameter.eDataType)))
+        Parameters.Add(New TestParameter("PIO line out (0-7)", 0, TestParameter.eDataType.TYPE_UINT))
+        Parameters.Add(New TestParameter("0=SYNC, 1=CLK", 0, TestParameter.eDataType.TYPE_UINT))
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -998,11 +998,11 @@ Public Class pcmTimingInIfTest
     Inherits pcmTimingInTest
 
     Public Sub New()
-        MyBase.New(56, "PCM TIMING IN")
-        Parameters.Add(New TestParameter("Interface", 0, CType(4, TestParameter.eDataType)))
+        MyBase.New(Test.TestIDs.RADIOTEST_PCM_TIMING_IN_IF, "PCM TIMING IN")
+        Parameters.Add(New TestParameter("Interface", 0, TestParameter.eDataType.TYPE_UINT))
         ' Evaluated once at construction; a later change of ChipFamily does not change this
         ' instance's validity.
-        Me.mSupported = (TestEngine.ChipFamily = 1) 'Only supported on chip family 1 for now
+        Me.mSupported = (TestEngine.ChipFamily = eChipFamily.BC04) 'Only supported on chip family 1 for now
     End Sub
     ReadOnly mSupported As Boolean
 
@@ -1031,7 +1031,7 @@ Public Class ctsRtsLBTest
     Inherits radioTest     ' BT HCI
 
     Public Sub New()
-        MyBase.New(42, "CTS RTS LB")
+        MyBase.New(Test.TestIDs.RADIOTEST_CTS_RTS_LB, "CTS RTS LB")
 
     End Sub
 
