@@ -196,7 +196,7 @@ Public Class RadioStopTest
     Inherits Test
 
     Public Sub New()
-        MyBase.New("RADIO STOP")
+        MyBase.New(RAD_STOP_TEST_NAME)
     End Sub
 
     Public Overrides Function PerformTest() As Integer
@@ -259,7 +259,7 @@ Public Class TransmitPktTest
     Inherits ContinuousTest
 
     Public Sub New()
-        MyBase.New("PACKET TRANSMIT")
+        MyBase.New(PKT_TX_TEST_NAME)
         Parameters.Add(New TestParameter("Channel (0-39)", DEFAULT_RF_CHANNEL, TestParameter.eDataType.dt_uint16))
         Parameters.Add(New TestParameter("Pkt. Length (0-37)", 37, TestParameter.eDataType.dt_uint16))
         Parameters.Add(New TestParameter("Payload Type (0-7)", 0, TestParameter.eDataType.dt_uint16))
@@ -271,7 +271,7 @@ Public Class TransmitPktTest
     Public Overrides Function PerformTest() As Integer
         ' A packet count of 0 leaves polling off. Any other count turns it on. The flag is set
         ' before the start call, so it is set even if the start fails.
-        mIsContinuousEnabled = (Not CBool(Parameters(3).Value = 0))
+        mIsContinuousEnabled = (Parameters(3).Value <> 0)
 
         Dim channel As Byte = CType(Parameters(0).Value, Byte)
         Dim error_no As Integer = uEnergyTest.uetRadTxStart(TestEngine.ConnHandle, _
@@ -351,7 +351,7 @@ Public Class ReceiveTest
     Inherits ContinuousTest
 
     Public Sub New()
-        MyBase.New("RECEIVE")
+        MyBase.New(RX_TEST_NAME)
         Parameters.Add(New TestParameter("Channel (0-39)", DEFAULT_RF_CHANNEL, TestParameter.eDataType.dt_uint16))
     End Sub
 
@@ -556,7 +556,7 @@ Public Class GetAioTest
                                                         CType(Parameters(0).Value, Byte), voltage)
 
         ' The voltage is only shown when the driver returns 0.
-        If (error_no = 0) Then
+        If (error_no = uEnergyTest.UETERR_NO_ERROR) Then
             mReporter.Report(IReporter.ReportWindows.Tests, String.Format("AIO Voltage: {0}mV", voltage))
         End If
 

@@ -453,11 +453,11 @@ Public Class UetEngine
     ''' "Unknown", which then fails every short-name match in LoadPtFirmware.
     ''' </summary>
     Private Sub SetChipName(ByRef chipId As UInt16)
-        Dim num1 As Byte = CByte(chipId And &HFF)
-        Select Case num1
+        Dim family As Byte = CByte(chipId And &HFF)
+        Select Case family
             Case &H2B
-                Dim num2 As Byte = CByte((chipId And &HFF00) >> 8)
-                If (num2 >= &H41) Then
+                Dim revision As Byte = CByte((chipId And &HFF00) >> 8)
+                If (revision >= &H41) Then
                     mChipName = "DRANEBEX101x"
                 Else
                     mChipName = "DRANEBEX100x"
@@ -484,7 +484,7 @@ Public Class UetEngine
             Else
                 ' Close cleared the cached ID, so this queries the new connection. It throws
                 ' GetChipVersionError if the read fails.
-                SetChipName(CUShort((GetChipVersion())))
+                SetChipName(CUShort(GetChipVersion()))
             End If
         Else
             ' Run the ptest file, request a cold reset at same time. The device will return to HCI mode here.

@@ -137,7 +137,7 @@ Public MustInherit Class UetTesterInterface
     Protected Function DutLert(ByVal aChannel As Byte) As Integer
         Me.Report(String.Format("TESTER: LERT command received (Channel {0})", aChannel))
         Me.OnLeTestStarting()
-        Dim res As Integer = CheckUetRes(uEnergyTest.uetRadRxStart(mConnHandle, aChannel), "RECEIVE")
+        Dim res As Integer = CheckUetRes(uEnergyTest.uetRadRxStart(mConnHandle, aChannel), Test.RX_TEST_NAME)
         If res = 0 Or res = 1 Then
             UpdateState(TestStatus.TESTING_RX)
         End If
@@ -148,7 +148,7 @@ Public MustInherit Class UetTesterInterface
         Me.Report(String.Format("TESTER: LETT command received (Channel {0}, Length {1}, Payload Type {2})", _
                                 aChannel, aLength, aPayloadType))
         Me.OnLeTestStarting()
-        Dim res As Integer = CheckUetRes(uEnergyTest.uetRadTxStart(mConnHandle, aChannel, aLength, aPayloadType, 0), "PACKET TRANSMIT")
+        Dim res As Integer = CheckUetRes(uEnergyTest.uetRadTxStart(mConnHandle, aChannel, aLength, aPayloadType, 0), Test.PKT_TX_TEST_NAME)
         If res = 0 Or res = 1 Then
             UpdateState(TestStatus.TESTING_TX)
         End If
@@ -177,7 +177,7 @@ Public MustInherit Class UetTesterInterface
 
         ' Stop the RX
         If res = 0 Or res = 1 Then
-            res = CheckUetRes(uEnergyTest.uetRadStop(mConnHandle), "RADIO STOP")
+            res = CheckUetRes(uEnergyTest.uetRadStop(mConnHandle), Test.RAD_STOP_TEST_NAME)
             If res = 0 Or res = 1 Then
                 UpdateState(TestStatus.IDLE)
             End If

@@ -317,7 +317,7 @@ Public Class uEnergyTestControl
           ContinuousTest = theTest
         End If
       End If
-    Catch ex1 As OverflowException
+    Catch ex As OverflowException
       Report(IReporter.ReportWindows.Control, "Overflow during parameter conversion. Correct the parameter value(s).")
     Catch ex As Exception
       Report(IReporter.ReportWindows.Control, "Exception thrown by test: " & ex.Message)
