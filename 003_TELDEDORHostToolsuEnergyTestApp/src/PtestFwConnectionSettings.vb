@@ -191,11 +191,7 @@ Public Class PTestFwConnectionSettings
         'Get the top level registry key path for the Ptest settings
         If mPtestSettingsRegKeyPath Is Nothing Then
             ' The key path is built once per instance, with 3.1.0 as the fallback version.
-            mPtestSettingsRegKeyPath = PTEST_SETTINGS_REG_KEY_PATH _
-                & "\" & 3UI.ToString() _
-                & "." & 1UI.ToString() _
-                & "." & 0UI.ToString() _
-                & "\"
+            mPtestSettingsRegKeyPath = PTEST_SETTINGS_REG_KEY_PATH & "\3.1.0\"
 
             ' Use the current application version from the install.ver file, if
             ' possible, else use the default application version
